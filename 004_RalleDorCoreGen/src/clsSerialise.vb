@@ -1,0 +1,27 @@
+Public Class clsSerialise
+    Public Function SerialiseObject(ByVal obj As Object) As Byte()
+        Try
+            Dim ms As New System.IO.MemoryStream()
+            Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            bf.Serialize(ms, obj)
+            Dim byS() As Byte = ms.ToArray()
+            Return byS
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+    Public Function DeserialiseObject(ByVal byteData As Byte()) As Object
+        Try
+            Dim ms1 As New System.IO.MemoryStream(byteData)
+            Dim bf1 As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            Dim obj1 As Object = bf1.Deserialize(ms1)
+            Return obj1
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+    Public Function ObjectCopy(ByVal objSource As Object) As Object
+        Dim byData As Byte() = SerialiseObject(objSource)
+        Return DeserialiseObject((byData))
+    End Function
+End Class

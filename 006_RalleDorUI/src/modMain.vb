@@ -1,0 +1,26 @@
+Imports System.Windows.Input
+
+Partial Public Module modMain
+
+    Public ReadOnly objCmdCopyDOI As New RoutedUICommand("Copy DOI", "CopyDOI", GetType(frmMain))
+
+    Public Sub RegisterCommands(ByVal objFrm As frmMain)
+
+        Dim objCmdBind As CommandBinding
+
+        objCmdBind = New CommandBinding(objCmdCopyDOI)
+        AddHandler objCmdBind.CanExecute, AddressOf CanCopyDOI
+        AddHandler objCmdBind.Executed, AddressOf CopyDOI_Executed
+        objFrm.CommandBindings.Add(objCmdBind)
+
+    End Sub
+
+    ''' <summary>
+    ''' Always allows execution, so the Copy DOI command is never shown as disabled by this
+    ''' binding.
+    ''' </summary>
+    Public Sub CanCopyDOI(sender As Object, e As CanExecuteRoutedEventArgs)
+        e.CanExecute = True
+    End Sub
+
+End Module
