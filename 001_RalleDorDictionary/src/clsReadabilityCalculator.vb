@@ -60,7 +60,7 @@ Public Class clsReadabilityCalculator
             sTempSentance = Replace(sTempSentance, ":", "")
             sTempSentance = Replace(sTempSentance, ";", "")
             sTempSentance = Replace(sTempSentance, "-", "")
-            iLetterCount = sTempSentance.Length
+            iLetterCount = Len(sTempSentance)
             If iLetterCount = 0 Then iLetterCount = 1
 
             'FleschKincaid -------------------------------------------------
