@@ -78,7 +78,7 @@ Public Class UDElement
         Public txtValue As String
 
         'Create new attribute data
-        Public Sub New(ByVal Type As eAttributeType, ByVal szKey As String, ByVal szValue As String)
+        Public Sub New(ByVal Type As eAttributeType, Optional ByVal szKey As String = "", Optional ByVal szValue As String = "")
             AttribType = Type
             txtKey = szKey
             txtValue = szValue

@@ -60,7 +60,7 @@ Public Class dlgCharacterNames : Inherits Window
     '//Name
     '//
     Private Sub btLuckyDip_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles btLuckyDip.Click
-        Dim szRand As String = m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.eFullName)
+        Dim szRand As String = m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.Any)
         ' Only the first two space-separated parts are used. "Ann Lee Smith" gives "Ann" and
         ' "Lee". A single part keeps the previous last name.
         Dim szNames() As String = Split(szRand, " ")
@@ -115,9 +115,9 @@ Public Class dlgCharacterNames : Inherits Window
         ' after the combo changes.
         Select Case cbFirstNameType.SelectedIndex
             Case 0 '//Male First Name
-                Return m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.eMaleFirstName)
+                Return m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.MaleName)
             Case 1 '//Female First Name
-                Return m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.eFemaleFirstName)
+                Return m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.FemaleName)
             Case Else
                 Return ""
         End Select
@@ -138,7 +138,7 @@ Public Class dlgCharacterNames : Inherits Window
         If idxLastNameList >= m_objLastNames.Count Then
             Dim objList As New List(Of String)
             For i = 1 To 12
-                objList.Add(m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.eLastName))
+                objList.Add(m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.LastName))
             Next
             m_objLastNames.Add(objList)
             SetListContents(lvLastNames, objList)
@@ -155,7 +155,7 @@ Public Class dlgCharacterNames : Inherits Window
     End Sub
     '//
     Private Function GetLastName() As String
-        Return m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.eLastName)
+        Return m_objNamesDict.GetRandomName(clsCharacterNameDictionary.eNameType.LastName)
     End Function
     '//
     '//Utilities

@@ -93,20 +93,20 @@ Partial Public Class ctlSectionListItem
         txtCompleted.Text = "Completed: " & m_objSection.dtDraft.ToString("dd-MMMM-yy")
 
         Select Case m_objSection.Status
-            Case UDObject.eStatus.Drafted
+            Case UDObject.eStatus.Draft
                 txtDraft.Text = "Draft: " & m_objSection.dtDraft.ToString("dd-MMMM-yy")
                 m_objSection.dtCompleted = Now
                 txtCompleted.Text = "Completed: " & m_objSection.dtCompleted.ToString("dd-MMMM-yy")
                 SetStatusAppearance(Colors.GreenYellow, 1.0, 5, 10, 1.0)
 
-            Case UDObject.eStatus.Unstarted
+            Case UDObject.eStatus.InProgess
                 'clear completed date
                 m_objSection.dtDraft = Now
                 txtDraft.Text = "Draft: " & m_objSection.dtDraft.ToString("dd-MMMM-yy")
                 txtCompleted.Text = ""
                 SetStatusAppearance(Colors.Yellow, 1.0, 5, 10, 1.0)
 
-            Case UDObject.eStatus.Usable
+            Case UDObject.eStatus.Completed
                 'clear draft date.
                 txtDraft.Text = ""
                 txtCompleted.Text = ""

@@ -24,11 +24,11 @@ Partial Public Class ctlSectionListViewItemTicked
 
         ' A status outside these three gets no shadow.
         Select Case m_objSection.Status
-            Case UDObject.eStatus.Usable
+            Case UDObject.eStatus.Completed
                 SetStatusAppearance(Colors.Red, 1.0, 2, 5)
-            Case UDObject.eStatus.Unstarted
+            Case UDObject.eStatus.InProgess
                 SetStatusAppearance(Colors.Yellow, 1.0, 2, 5)
-            Case UDObject.eStatus.Drafted
+            Case UDObject.eStatus.Draft
                 SetStatusAppearance(Colors.GreenYellow, 1.0, 2, 5)
         End Select
 
