@@ -66,7 +66,7 @@ Friend Class clsEditorHelpers
         Return res
     End Function
 
-    Private Shared Function GetInlineFromCollection(collection As Documents.InlineCollection) As InlineUIContainer
+    Private Shared Function GetInlineFromCollection(collection As System.Windows.Documents.InlineCollection) As InlineUIContainer
         Dim res As InlineUIContainer = Nothing
         Dim inline0 As Inline
         For Each inline0 In collection

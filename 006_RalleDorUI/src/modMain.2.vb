@@ -12,7 +12,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media.Animation
 Imports RalleDor.CoreGen
 
-Module modMain
+Partial Module modMain
 
     Public bOffline As Boolean = False
     Public txtLicenseCode As String = ""
