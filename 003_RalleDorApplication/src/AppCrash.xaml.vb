@@ -23,6 +23,18 @@ Partial Class AppCrash
         ' Setting the main window as owner lets CenterOwner place the dialog over it.
         Me.Owner = Application.Current.MainWindow
         m_bRestored = bRestored
+
+        ' The stored error holds the exception and its stack trace; its first line names the error.
+        tb1.Text = "RalleDor stopped unexpectedly the last time it ran."
+        tb2.Text = Split(My.Settings.txtCrashError, vbCrLf)(0)
+        tb2.ToolTip = My.Settings.txtCrashError
+        If m_bRestored Then
+            tb3.Text = "The document you were working on has been restored from the copy saved at the crash. The version it replaced is kept beside it as a "".PreCrash.few"" file."
+        Else
+            tb3.Text = "No document was restored; your documents are as they were last saved."
+        End If
+        tb4.Text = "Do you want to send this error report to help fix the problem?"
+        tb5.Text = "Press Done to continue."
     End Sub
 
     WithEvents m_objTimer As Timers.Timer

@@ -1,3 +1,5 @@
+Namespace My
+
 
 <Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(),  _
  Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "10.0.0.0"),  _
@@ -85,3 +87,15 @@ Partial Friend NotInheritable Class MySettings
         End Set
     End Property
 End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(), _
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()> _
+    Friend Module MySettingsProperty
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")> _
+        Friend ReadOnly Property Settings() As Global.RalleDor.Application.My.MySettings
+            Get
+                Return Global.RalleDor.Application.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace

@@ -222,7 +222,7 @@ Public Class PublishMain
                     'Save the text in m_objCompiledResult as a text file
                     System.IO.File.WriteAllText(szFilePath, m_objCompiledResult)
                     ' Only Yes opens the file. No and Cancel both just let the wizard close.
-                    If modMain.ProductMessageBox("Do you want to open your published text file with its default program, now?", MsgBoxStyle.YesNoCancel, "RalleDor") = MsgBoxResult.Yes Then
+                    If UI.modMain.ProductMessageBox("Do you want to open your published text file with its default program, now?", MsgBoxStyle.YesNoCancel, "RalleDor") = MsgBoxResult.Yes Then
                         System.Diagnostics.Process.Start(szFilePath)
                     End If
                 End If
@@ -234,7 +234,7 @@ Public Class PublishMain
                 Else
                     'Save the text in m_objCompiledResult as an RTF file
                     System.IO.File.WriteAllText(szFilePath, m_objCompiledResult)
-                    If modMain.ProductMessageBox("Do you want to open your published rich text file with its default program, now?", MsgBoxStyle.YesNoCancel, "RalleDor") = MsgBoxResult.Yes Then
+                    If UI.modMain.ProductMessageBox("Do you want to open your published rich text file with its default program, now?", MsgBoxStyle.YesNoCancel, "RalleDor") = MsgBoxResult.Yes Then
                         System.Diagnostics.Process.Start(szFilePath)
                     End If
                 End If
@@ -247,7 +247,7 @@ Public Class PublishMain
                     'Save the text in m_objCompiledResult as a web page
                     Dim objConversion As RalleDor.Documents.clsFlowDocumentHandler.clsHTMLConverter = m_objCompiledResult
                     objConversion.SaveHTMLToFile(szFilePath)
-                    If modMain.ProductMessageBox("Do you want to open your published web page in your browser?", MsgBoxStyle.YesNoCancel, "RalleDor") = MsgBoxResult.Yes Then
+                    If UI.modMain.ProductMessageBox("Do you want to open your published web page in your browser?", MsgBoxStyle.YesNoCancel, "RalleDor") = MsgBoxResult.Yes Then
                         System.Diagnostics.Process.Start(szFilePath)
                     End If
                 End If
@@ -260,7 +260,7 @@ Public Class PublishMain
                     'Save the text in m_objCompiledResult as a web assembly
                     Dim objConversion As RalleDor.Documents.clsFlowDocumentHandler.clsHTMLConverter = m_objCompiledResult
                     objConversion.SaveAllAsZipFile(szFilePath)
-                    If modMain.ProductMessageBox("Do you want to open your published web assembly zip file?", MsgBoxStyle.YesNoCancel, "RalleDor") = MsgBoxResult.Yes Then
+                    If UI.modMain.ProductMessageBox("Do you want to open your published web assembly zip file?", MsgBoxStyle.YesNoCancel, "RalleDor") = MsgBoxResult.Yes Then
                         System.Diagnostics.Process.Start(szFilePath)
                     End If
                 End If

@@ -28,7 +28,7 @@ Public Class TrialExpired
 
     Public ReadOnly Property Theme() As clsTheme
         Get
-            Return modMain.objTheme
+            Return UI.modMain.objTheme
         End Get
     End Property
 

@@ -43,7 +43,7 @@ Public Class TrialProgress
 
     Public ReadOnly Property Theme() As DataModel.clsTheme
         Get
-            Return modMain.objTheme
+            Return UI.modMain.objTheme
         End Get
     End Property
 

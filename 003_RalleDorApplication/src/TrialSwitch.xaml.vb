@@ -30,7 +30,7 @@ Public Class TrialSwitch
     Private Sub TrialSwitch_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Me.Tag = Nothing
 
-        If modMain.bRestricted = True Then
+        If UI.modMain.bRestricted = True Then
             Me.Title = "Enable RalleDor Professional Trial"
             Me.btOk.Text = "Enable Trial"
         Else
@@ -59,20 +59,20 @@ Public Class TrialSwitch
 
     Public ReadOnly Property Theme() As DataModel.clsTheme
         Get
-            Return modMain.objTheme
+            Return UI.modMain.objTheme
         End Get
     End Property
 
     Private Sub btOk_Click(sender As Object, e As RoutedEventArgs) Handles btOk.Click
 
-        If modMain.bRestricted = True Then
+        If UI.modMain.bRestricted = True Then
             modMain.objLicense.State = clsLicense.eState.ProTrialActive
         Else
             modMain.objLicense.State = clsLicense.eState.ProTrialStandard
         End If
 
         modMain.objLicense.Touch(False)
-        modMain.bRestricted = modMain.objLicense.Restricted
+        UI.modMain.bRestricted = modMain.objLicense.Restricted
 
         Me.Tag = "Changed"
         Me.Close()

@@ -25,7 +25,7 @@ Public Class TrialUpgrade
 
     Public ReadOnly Property Theme() As clsTheme
         Get
-            Return modMain.objTheme
+            Return UI.modMain.objTheme
         End Get
     End Property
 
@@ -65,7 +65,7 @@ Public Class TrialUpgrade
             If szUnlockCode <> "" And szCode <> "" Then
                 If modMain.objLicense.Unlock(szUnlockCode, szCode) Then
                     objContent.ForceNavigate("http://www.product-site.example/app/upgrade/completeok.php", modMain.objLicense.LicenseCode, modMain.objLicense.State)
-                    modMain.bRestricted = False
+                    UI.modMain.bRestricted = False
                     btOk.Text = "Finish"
                     btCancel.Visibility = System.Windows.Visibility.Hidden
                     Me.Tag = "Unlocked"
@@ -75,7 +75,7 @@ Public Class TrialUpgrade
                     btCancel.Visibility = System.Windows.Visibility.Hidden
                 End If
 
-                modMain.SetVisibility(btOk, True, False)
+                UI.modMain.SetVisibility(btOk, True, False)
             End If
 
         End If

@@ -25,7 +25,7 @@ Public Class TrialWelcome
 
     Public ReadOnly Property Theme() As DataModel.clsTheme
         Get
-            Return modMain.objTheme
+            Return UI.modMain.objTheme
         End Get
     End Property
 
@@ -40,7 +40,7 @@ Public Class TrialWelcome
 
     Private Sub btCancel_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btCancel.Click
 
-        modMain.ProductMessageBox("You have chosen not to start a Professional Trial now. You can still start it anytime you like by going to Trial menu option and selecting the 'Enable Professional Trial' option.", MsgBoxStyle.OkOnly, "RalleDor")
+        UI.modMain.ProductMessageBox("You have chosen not to start a Professional Trial now. You can still start it anytime you like by going to Trial menu option and selecting the 'Enable Professional Trial' option.", MsgBoxStyle.OkOnly, "RalleDor")
 
         Me.Close()
 

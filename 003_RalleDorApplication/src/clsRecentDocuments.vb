@@ -179,7 +179,7 @@ Public Class clsRecentDocuments
 
         ReadOnly Property Theme As clsTheme
             Get
-                Return modMain.objTheme
+                Return UI.modMain.objTheme
             End Get
         End Property
     End Class
@@ -199,9 +199,9 @@ Public Class clsRecentDocuments
         Dim objRD As clsRecentDocument = GetAddToRecentDocuments(objUDoc)
         objRD.LastModified = Now
 
-        ' Sorts oldest first. The menu collection is not refreshed, so it keeps its previous order
+        ' Sorts newest first. The menu collection is not refreshed, so it keeps its previous order
         ' until the next refresh.
-        Call m_objRecentDocuments.Sort(Function(x As clsRecentDocument, y As clsRecentDocument) x.LastModified.CompareTo(y.LastModified))
+        Call m_objRecentDocuments.Sort(Function(x As clsRecentDocument, y As clsRecentDocument) y.LastModified.CompareTo(x.LastModified))
     End Sub
     Public Sub DocumentOpened(ByVal objUDoc As UDContainer)
         Dim objRD As clsRecentDocument = GetAddToRecentDocuments(objUDoc)
@@ -282,7 +282,7 @@ Public Class clsRecentDocuments
         ' The limit is applied only when an entry is added here; entries loaded from settings are
         ' not trimmed.
         If m_objRecentDocuments.Count > RECENT_DOCUMENTS_LIMIT Then
-            Call m_objRecentDocuments.RemoveRange(19, m_objRecentDocuments.Count - RECENT_DOCUMENTS_LIMIT)
+            Call m_objRecentDocuments.RemoveRange(RECENT_DOCUMENTS_LIMIT, m_objRecentDocuments.Count - RECENT_DOCUMENTS_LIMIT)
         End If
         Call RefreshCollection()
         Return objNRD

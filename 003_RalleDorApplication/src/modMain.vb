@@ -15,6 +15,24 @@ Imports System.Windows.Media.Animation
 
 
 ''' <summary>
+''' The program's own state. The theme, the restriction flag, the tips and the shared helpers are
+''' the UI's (RalleDor.UI.modMain), which the explorer and its views read as well.
+''' </summary>
+Module modMain
+    Public objLicense As clsLicense
+    Public objUDocHandler As UDHandler
+    Public objRecentDocuments As clsRecentDocuments
+    ''' <summary>
+    ''' The document of the item selected in the explorer, or Nothing.
+    ''' </summary>
+    Public objSelectedUDoc As UDContainer
+    ''' <summary>
+    ''' The guide document shipped beside the exe.
+    ''' </summary>
+    Public szQuickStartGuide As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Quick Start Guide.few")
+End Module
+
+''' <summary>
 ''' Saves the open document when the program fails, and on the next start replaces it with its
 ''' ".bak" copy when that copy is larger.
 ''' </summary>

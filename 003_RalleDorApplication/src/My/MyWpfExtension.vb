@@ -69,11 +69,9 @@ Namespace My
         End Property
 
         ''' <summary>
-        ''' Groups every Window type under My.Windows, naming the methods that create and release
-        ''' each instance.
+        ''' Holds the program's windows under My.Windows; the members below create and release each
+        ''' instance.
         ''' </summary>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", _
-            "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         <Global.System.Runtime.CompilerServices.CompilerGenerated()> _
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         Friend NotInheritable Class MyWindows
