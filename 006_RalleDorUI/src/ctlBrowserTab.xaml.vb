@@ -86,9 +86,7 @@ Partial Public Class ctlBrowserTab
         objBB.wb.Refresh()
     End Sub
 
-    Private Sub btStartingPage_MouseLeftButtonDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles btStartingPage.MouseLeftButtonDown
-        ' txtStartingPageURL is only assigned by the right-click dialog; the load path reads the
-        ' homepage from My.Settings instead.
+    Private Sub btStartingPage_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btStartingPage.Click
         Navigate(txtStartingPageURL)
     End Sub
 
@@ -117,7 +115,7 @@ Partial Public Class ctlBrowserTab
         objCHD = Nothing
     End Sub
 
-    Private m_txtStartingPageURL As String
+    Private m_txtStartingPageURL As String = My.Settings.txtBrowserHomepage
     Property txtStartingPageURL() As String
         Get
             Return m_txtStartingPageURL

@@ -58,6 +58,20 @@ Partial Public Class ctlEditor : Inherits UserControl
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The font of the header labels above the toolbar buttons
+    ''' </summary>
+    Public Property HeaderFontFamily As FontFamily
+        Get
+            Return objToolbar.tbHeader.FontFamily
+        End Get
+        Set(value As FontFamily)
+            objToolbar.tbHeader.FontFamily = value
+            objToolbar.tbTitle.FontFamily = value
+            objToolbar.tbDoc.FontFamily = value
+        End Set
+    End Property
+
     Public Sub SetHeaderLabels(szObject As String, szDoc As String)
         ' Set parent document location and section title
         objToolbar.tbTitle.Text = szObject
@@ -345,7 +359,8 @@ Partial Public Class ctlEditor : Inherits UserControl
                     ' The object is discarded on failure so the next press tries Prepare again.
                     ' The message is only shown outside the Vista group.
                     m_objDictate = Nothing
-                    objToolbar.btReadback_isTogglePressed = False
+                    objToolbar.btDictate.isTogglePressed = False
+                    objToolbar.btReadback.IsEnabled = True
                     Exit Sub
                 End If
             End If

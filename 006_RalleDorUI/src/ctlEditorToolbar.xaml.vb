@@ -212,7 +212,7 @@ Partial Public Class ctlEditorToolbar
         End Set
     End Property
     Public Event Request_ParaRightToLeft(ByVal isTogglePressed As Boolean)
-    Private Sub btParaRightToLeft_LeftMouseClicked()
+    Private Sub btParaRightToLeft_LeftMouseClicked() Handles btParaRightToLeft.LeftMouseClicked
         '? You can never press RTL and retain it only when you press LTR
         If (btParaRightToLeft.isTogglePressed = False) Then
             btParaRightToLeft.isTogglePressed = True
@@ -297,7 +297,7 @@ Partial Public Class ctlEditorToolbar
         End Set
     End Property
     Public Event Request_AlignJustify(ByVal isTogglePressed As Boolean)
-    Private Sub btAlignJustify_LeftMouseClicked()
+    Private Sub btAlignJustify_LeftMouseClicked() Handles btAlignJustify.LeftMouseClicked
         ' This is the same radio rule as left alignment. A repeat click on the pressed button
         ' raises no request.
         If (btAlignJustify.isTogglePressed = False) Then

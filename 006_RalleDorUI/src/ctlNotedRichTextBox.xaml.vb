@@ -304,6 +304,13 @@ Partial Public Class ctlNotedRichTextBox
         sldZoom.Value = value
     End Sub
 
+    ''' <summary>
+    ''' The slider value scales the editor, e.g. 2 shows the prose at twice its size.
+    ''' </summary>
+    Private Sub sldZoom_ValueChanged(ByVal Value As Double) Handles sldZoom.ValueChanged
+        NativeRTB.LayoutTransform = New System.Windows.Media.ScaleTransform(Value, Value)
+    End Sub
+
 #End Region
 
 #Region "General Events To Code Editor"

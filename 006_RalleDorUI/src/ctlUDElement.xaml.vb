@@ -39,6 +39,7 @@ Public Class ctlUDElement
         End If
 
         objNotes.Document = m_objItem.objFDNotes
+        objNotes.NotesMode = True
         objNotes.SetHeaderLabels(m_objItem.txtName, m_objItem.objDocument.txtName)
         objThoughts.objThought = m_objItem.objThought
         objThoughts.Restricted = bRestricted

@@ -34,6 +34,7 @@ Public Class ctlUDSection
         objProse.SetHeaderLabels(m_objItem.txtName, m_objItem.objDocument.txtName)
         objProse.SyncSideNotesFromThoughtObject(m_objItem.objSideNoteThought)
         objNotes.Document = m_objItem.objFDNotes
+        objNotes.NotesMode = True
         objNotes.SetHeaderLabels(m_objItem.txtName, m_objItem.objDocument.txtName)
 
         objThoughts.objThought = m_objItem.objThought
