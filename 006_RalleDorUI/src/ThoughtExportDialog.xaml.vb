@@ -153,6 +153,13 @@ Public Class ThoughtExportDialog
     End Sub
 
     ''' <summary>
+    ''' Closing by the title bar also puts the main window back.
+    ''' </summary>
+    Private Sub ThoughtExportDialog_Closed(sender As Object, e As System.EventArgs) Handles Me.Closed
+        Application.Current.MainWindow = m_objMainAppWindow
+    End Sub
+
+    ''' <summary>
     ''' Generates the image from the specified Canvas
     ''' </summary>
     ''' <param name="surface"></param>

@@ -300,6 +300,11 @@ Public Class clsGenericCanvas
     End Function
 
 
+    Private Sub clsGenericCanvas_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+        ' Paints the saved style, so the empty canvas takes right-clicks and drops from the start.
+        BackgroundStyle = m_BackgroundStyle
+    End Sub
+
     Protected Sub clsPlanningCanvas_SizeChanged(ByVal sender As Object, ByVal e As System.Windows.SizeChangedEventArgs) Handles Me.SizeChanged
         ' Only the graph brush depends on the canvas size; the cork image brush is left alone.
         If BackgroundStyle = eBackgroundStyle.Graph Then Background = CanvasGridBrush()

@@ -261,12 +261,12 @@ Public Class clsThoughtCanvasChild
 
     Private m_pPos As System.Windows.Point
     ''' <summary>
-    ''' The getter returns the last value set here. ReadXML and direct Canvas.SetLeft or SetTop
-    ''' calls don't update it.
+    ''' The getter reads where the child stands now, so it also follows ReadXML, drags and
+    ''' resizes, which set Canvas.Left and Canvas.Top directly.
     ''' </summary>
     Public Property Position As Point
         Get
-            Return m_pPos
+            Return New Point(Canvas.GetLeft(Me), Canvas.GetTop(Me))
         End Get
         Set(value As Point)
             m_pPos = value
@@ -288,7 +288,7 @@ Public Class clsThoughtCanvasChild
     End Function
 
     Protected Sub MenuOpenClicked()
-
+        Evoke()
     End Sub
 
     Protected Sub MenuCopyClicked()

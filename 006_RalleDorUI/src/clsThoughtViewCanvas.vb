@@ -191,6 +191,13 @@ Public Class clsThoughtViewCanvas
                 Canvas.SetTop(C, Canvas.GetTop(C) - ptTopLeftOldBoundary.Y + 10)
 
             Next
+
+            ' The canvas takes the size of its items with the same margin, so the scroll viewer
+            ' around it can pan and zoom to all of them.
+            If Me.Children.Count > 0 Then
+                Me.Width = ptBottomRightCurrentBoundary.X - ptTopLeftOldBoundary.X + 20
+                Me.Height = ptBottomRightCurrentBoundary.Y - ptTopLeftOldBoundary.Y + 20
+            End If
         End Set
 
     End Property

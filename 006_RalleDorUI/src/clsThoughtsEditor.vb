@@ -85,7 +85,10 @@ Public Class clsThoughtsEditor
             ' This link is added before the data is collected, so the copied content carries a
             ' link back to this thought.
             AddNewThoughtLink(objThought, New Point(1, 1))
+            ' The owner's editor answers the owner's request, a free thought's editor the
+            ' thought's own, so both are asked.
             objThought.objParent.CollectAllData()
+            objThought.CollectAllData()
 
             Dim objThoughts As UDThoughts = objThought.objDocument.objThoughts
             Dim strName As String = "From " & objThought.objParent.txtName
@@ -101,6 +104,7 @@ Public Class clsThoughtsEditor
             objCanvasChildren.Clear()
             AddNewThoughtLink(objNewThought, New Point(5, 5))
             objThought.objParent.CollectAllData()
+            objThought.CollectAllData()
         Catch ex As Exception
 
         End Try

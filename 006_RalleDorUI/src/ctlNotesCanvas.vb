@@ -6,6 +6,9 @@ Public Class ctlNotesCanvas
 
     Public Sub New()
         MyBase.new()
+        ' Set before any content is loaded, so thought links read into this canvas open in the
+        ' quick view.
+        SideNoteCanvas = True
 
     End Sub
 
@@ -24,6 +27,14 @@ Public Class ctlNotesCanvas
     ''' </summary>
     Public Sub Refresh()
         ContextMenu = GetContextMenu()
+    End Sub
+
+    ''' <summary>
+    ''' A child copied on any canvas since the menu was built shows up as Paste on the next
+    ''' right-click.
+    ''' </summary>
+    Private Sub ctlNotesCanvas_PreviewMouseRightButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Me.PreviewMouseRightButtonDown
+        Refresh()
     End Sub
     Public Function GetContextMenu() As ContextMenu
         Dim objContext As New ContextMenu

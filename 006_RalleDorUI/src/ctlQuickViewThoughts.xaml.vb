@@ -35,6 +35,7 @@ Public Class ctlQuickViewThoughts
             SetVisibility(imgParent, False, True)
         Else
             imgParent.Source = objThought.objParent.imgTreeViewImage
+            SetVisibility(imgParent, True)
         End If
 
     End Sub

@@ -20,6 +20,20 @@ Public Class ctlThoughtEditor
         ' Assigning the WithEvents field here attaches ThemeChanged. Theme changes before Loaded
         ' are not seen.
         Me.m_objTheme = objTheme
+        ' The canvas paints the saved style when it loads; the toggle shows the same style.
+        If objCanvas.BackgroundStyle = clsGenericCanvas.eBackgroundStyle.Cork Then imgBackgroundGraph_MouseLeftButtonDown(Nothing, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Set by the section editor on its Thoughts tab.
+    ''' </summary>
+    Public Property SectionTab As Boolean
+
+    ''' <summary>
+    ''' Passes the canvas's changes on to the editor's host, which marks the document changed.
+    ''' </summary>
+    Private Sub objCanvas_HasChanged() Handles objCanvas.HasChanged
+        RaiseEvent HasChanged()
     End Sub
 
     Public Property ThoughtDocument As String

@@ -231,9 +231,9 @@ Partial Public Class ctlThoughtElementCard
         objXMLWriter.WriteStartElement("ElementCard")
         MyBase.WriteXML(objXMLWriter)
 
-        ' m_objElement must be set before saving. A card restored by ReadXML only has oidElement
-        ' set.
-        objXMLWriter.WriteAttributeString("oid", m_objElement.oid)
+        ' oidElement is set both by objElement and by ReadXML, so a pasted card whose element is
+        ' not looked up yet is saved too.
+        objXMLWriter.WriteAttributeString("oid", oidElement)
         ' The colour is saved as its number, for example Blue is saved as "2".
         objXMLWriter.WriteAttributeString("Color", CType(m_CardColor, Byte).ToString())
         objXMLWriter.WriteAttributeString("Body", txtBody.Text)

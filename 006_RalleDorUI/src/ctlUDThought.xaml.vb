@@ -65,6 +65,13 @@ Public Class ctlUDThought
     tbMain.SelectedIndex = CType(TabIndex, Integer)
   End Sub
 
+  ''' <summary>
+  ''' The thought's canvas is on the first tab.
+  ''' </summary>
+  Public Sub ShowThoughtTab()
+    SetTabIndex(0)
+  End Sub
+
   Public Event ThoughtSelected(objThought As UDObject)
 
   Private Sub objThoughts_ThoughtRedirectRequest(objThought As UDThought) Handles objThoughts.ThoughtRedirectRequest

@@ -94,11 +94,14 @@ Public Class ctlUDThoughts
 
     Dim eStyle As ctlListViewItem.eStyle = Nothing
     eStyle = ctlListViewItem.eStyle.Normal   'Start from default
-    If bReadOnly Then eStyle += ctlListViewItem.eStyle.[ReadOnly]
-    ' A thought with no canvas children also gets the Adding style.
-    If objThought.CanvasChildrenCount <= 0 Then eStyle += ctlListViewItem.eStyle.Adding
+    If bReadOnly Then eStyle += ctlListViewItem.eStyle.NoNameChange
+    ' A thought with no canvas children is also shown translucent.
+    If objThought.CanvasChildrenCount <= 0 Then eStyle += ctlListViewItem.eStyle.Translucent
 
     mcItem = New ctlListViewItem(objThought, eStyle, szNameOverride)
+    ' ThoughtSelected opens the owner on its thought tab; the item must not also select the
+    ' thought itself, which is no item of the tree.
+    mcItem.IsSelectOnClick = False
     AddHandler mcItem.ItemSelected, AddressOf ListItemItemSelected
     wpChildren.Children.Add(mcItem)
   End Sub
@@ -159,6 +162,13 @@ Public Class ctlUDThoughts
 
   Public Sub SetTabIndex(ByVal TabIndex As Int16)
     tbMain.SelectedIndex = CType(TabIndex, Integer)
+  End Sub
+
+  ''' <summary>
+  ''' The overview of all thoughts is on the first tab.
+  ''' </summary>
+  Public Sub ShowThoughtTab()
+    SetTabIndex(0)
   End Sub
 
   ''' <summary>
