@@ -69,13 +69,13 @@ Public Class PublishMain
             Case eTabs.Includes
                 'Skip sectioning here for now because we don't have that option implemented yet
                 Select Case m_FormatType
-                    Case ctlPublishFormat.eFormatType.Print
+                    Case ctlPublishFormat.eFormatType.PRINT
                         SetVisibility(tbMain.Items(3), True, False)
                         tbMain.SelectedIndex = 3
-                    Case ctlPublishFormat.eFormatType.Text
+                    Case ctlPublishFormat.eFormatType.TEXT
                         SetVisibility(tbMain.Items(3), True, False)
                         tbMain.SelectedIndex = 3
-                    Case ctlPublishFormat.eFormatType.RichText
+                    Case ctlPublishFormat.eFormatType.RTF
                         SetVisibility(tbMain.Items(3), True, False)
                         tbMain.SelectedIndex = 3
                     Case Else
@@ -101,11 +101,11 @@ Public Class PublishMain
             Case eTabs.Compile
                 'Skip sectioning here for now because we don't have that option implemented yet
                 Select Case m_FormatType
-                    Case ctlPublishFormat.eFormatType.Print
+                    Case ctlPublishFormat.eFormatType.PRINT
                         tbMain.SelectedIndex = 1
-                    Case ctlPublishFormat.eFormatType.Text
+                    Case ctlPublishFormat.eFormatType.TEXT
                         tbMain.SelectedIndex = 1
-                    Case ctlPublishFormat.eFormatType.RichText
+                    Case ctlPublishFormat.eFormatType.RTF
                         tbMain.SelectedIndex = 1
                     Case Else
                         tbMain.SelectedIndex = 1
@@ -128,21 +128,21 @@ Public Class PublishMain
                 SetVisibility(tbMain.Items(3), False, True)
             Case eTabs.Includes
                 Select Case m_FormatType
-                    Case ctlPublishFormat.eFormatType.Print
+                    Case ctlPublishFormat.eFormatType.PRINT
                         SetButtonText("<< Back", "Change the format for publishing", "Next >>", "Go ahead to compile your document for printing")
                         Exit Select
-                    Case ctlPublishFormat.eFormatType.Text
+                    Case ctlPublishFormat.eFormatType.TEXT
                         SetButtonText("<< Back", "Change the format for publishing", "Next >>", "Go ahead to compile your document for text file export")
                         Exit Select
-                    Case ctlPublishFormat.eFormatType.RichText
+                    Case ctlPublishFormat.eFormatType.RTF
                         SetButtonText("<< Back", "Change the format for publishing", "Next >>", "Go ahead to compile your document")
-                    Case ctlPublishFormat.eFormatType.Web
-                        SetButtonText("<< Back", "Change the format for publishing", "Next >>", "Go ahead to compile your document")
-                        Exit Select
-                    Case ctlPublishFormat.eFormatType.WebAssembly
+                    Case ctlPublishFormat.eFormatType.HTML
                         SetButtonText("<< Back", "Change the format for publishing", "Next >>", "Go ahead to compile your document")
                         Exit Select
-                    Case ctlPublishFormat.eFormatType.Ereader
+                    Case ctlPublishFormat.eFormatType.WEB
+                        SetButtonText("<< Back", "Change the format for publishing", "Next >>", "Go ahead to compile your document")
+                        Exit Select
+                    Case ctlPublishFormat.eFormatType.EPUB
                         SetButtonText("<< Back", "Change the format for publishing", "Next >>", "Go ahead to compile your document")
                 End Select
             Case eTabs.Sectioning
@@ -195,7 +195,7 @@ Public Class PublishMain
     Private Sub objCompile_CompileSuccess(ByVal objResult As Object) Handles objCompile.CompileSuccess
         m_objCompiledResult = objResult
         Select Case m_FormatType
-            Case ctlPublishFormat.eFormatType.Print
+            Case ctlPublishFormat.eFormatType.PRINT
                 btNext.Text = "Print"
             Case Else
                 btNext.Text = "Save"
@@ -205,16 +205,16 @@ Public Class PublishMain
 
     ''' <summary>
     ''' This returns True only when a file was written, which lets the wizard close. Print, a
-    ''' cancelled save dialog and any format without a case here (such as Ereader) return False, so
+    ''' cancelled save dialog and any format without a case here (such as EPUB) return False, so
     ''' the window stays open.
     ''' </summary>
     Private Function ProcessCompilation() As Boolean
         Select Case m_FormatType
-            Case ctlPublishFormat.eFormatType.Print
+            Case ctlPublishFormat.eFormatType.PRINT
                 'The xps viewer will take care of the printing
                 objCompile.PrintFromViewer()
                 Return False
-            Case ctlPublishFormat.eFormatType.Text
+            Case ctlPublishFormat.eFormatType.TEXT
                 Dim szFilePath As String = GetSavePath("txt", "Text File", "Select the text file name")
                 If szFilePath = "" Then
                     Return False
@@ -227,7 +227,7 @@ Public Class PublishMain
                     End If
                 End If
                 Return True
-            Case ctlPublishFormat.eFormatType.RichText
+            Case ctlPublishFormat.eFormatType.RTF
                 Dim szFilePath As String = GetSavePath("rtf", "Rich Text File", "Select the RTF file name")
                 If szFilePath = "" Then
                     Return False
@@ -239,7 +239,7 @@ Public Class PublishMain
                     End If
                 End If
                 Return True
-            Case ctlPublishFormat.eFormatType.Web
+            Case ctlPublishFormat.eFormatType.HTML
                 Dim szFilePath As String = GetSavePath("html", "Web page", "Select the HTML file name")
                 If szFilePath = "" Then
                     Return False
@@ -252,7 +252,7 @@ Public Class PublishMain
                     End If
                 End If
                 Return True
-            Case ctlPublishFormat.eFormatType.WebAssembly
+            Case ctlPublishFormat.eFormatType.WEB
                 Dim szFilePath As String = GetSavePath("zip", "Zipped Web Assembly", "Select the zip file name")
                 If szFilePath = "" Then
                     Return False

@@ -164,7 +164,7 @@ Partial Friend NotInheritable Class MySettings
     
     <Global.System.Configuration.UserScopedSettingAttribute(),  _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-     Global.System.Configuration.DefaultSettingValueAttribute("0.27")>  _
+     Global.System.Configuration.DefaultSettingValueAttribute("1")>  _
     Public Property dExplorerZoom() As Double
         Get
             Return CType(Me("dExplorerZoom"),Double)

@@ -88,7 +88,7 @@ Public Class ctlNewNovelWizard
 
     End Sub
 
-    Private Sub ckIsTarget_Checked(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles ckIsTarget.Checked
+    Private Sub ckIsTarget_Checked(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles ckIsTarget.Checked, ckIsTarget.Unchecked
 
         TargetTxt1.IsEnabled = ckIsTarget.IsChecked
         txtWords.IsEnabled = ckIsTarget.IsChecked

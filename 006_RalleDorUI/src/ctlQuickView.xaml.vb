@@ -10,7 +10,7 @@ Imports System.Collections.ObjectModel
 
 Partial Public Class ctlQuickView
 
-    Private m_objUDocs As System.Collections.ObjectModel.ObservableCollection(Of RalleDor.DataModel.UDContainer)
+    Private WithEvents m_objUDocs As System.Collections.ObjectModel.ObservableCollection(Of RalleDor.DataModel.UDContainer)
     Public Event ShowMeRequest()
     Private objItemTypeComboItems As New ObservableCollection(Of clsComboItem)
     Private objItemComboItems As New ObservableCollection(Of UDObject)
@@ -37,6 +37,17 @@ Partial Public Class ctlQuickView
             Next
         End Set
     End Property
+
+    ''' <summary>
+    ''' Documents opened after the list was handed over are heard as they join it, so a side-note
+    ''' thought link can open in the quick view before the panel has ever been shown.
+    ''' </summary>
+    Private Sub m_objUDocs_CollectionChanged(sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs) Handles m_objUDocs.CollectionChanged
+        If e.Action <> System.Collections.Specialized.NotifyCollectionChangedAction.Add Then Exit Sub
+        For Each objDoc As UDContainer In e.NewItems
+            AddHandler objDoc.ThoughtInQuickViewRequest, AddressOf SideNoteThoughtRequest
+        Next
+    End Sub
 
     Private Sub ctlQuickView_Initialized(sender As Object, e As System.EventArgs) Handles MyBase.Initialized
         cbDocuments.ItemsSource = m_objUDocs
@@ -423,7 +434,7 @@ Partial Public Class ctlQuickView
         ' ShowNotAvailablePanel(False). Doing this later would hide the text and reset
         ' objNotAvailable after they were set.
         cbItems.SelectedItem = Nothing
-        SetVisibility(txtNotAvailable)
+        SetVisibility(txtNotAvailable, True)
         txtNotAvailable.Text = "We are sorry but it is only possible to view Writing Prose and Thoughts."
         If objItem IsNot Nothing Then
             txtNotAvailable.Text &= vbNewLine & vbNewLine & "A quick view for " & objItem.txtName & " is not available."

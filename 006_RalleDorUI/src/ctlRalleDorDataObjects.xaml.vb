@@ -156,6 +156,17 @@ Public Class ctlRalleDorDataObjects
         RaiseEvent AddToHistory(objItem)
     End Sub
 
+    Private Sub objUDProductivity_AddToHistory(ByVal objItem As UDObject) Handles objUDProductivity.AddToHistory
+        RaiseEvent AddToHistory(objItem)
+    End Sub
+
+    ''' <summary>
+    ''' These editors also pass their tab index, which history does not keep.
+    ''' </summary>
+    Private Sub objTabbedEditor_AddToHistory(ByVal objItem As UDObject, ByVal TabIndex As Short) Handles objObjectCollectionPanel.AddToHistory, objUDThoughts.AddToHistory, objUDThought.AddToHistory
+        RaiseEvent AddToHistory(objItem)
+    End Sub
+
     Private Sub objUDContainer_ItemSelected(ByVal objItem As UDObject) Handles objUDContainer.ItemSelected
 
         ' A thought owned by the shown container only needs that editor's thought tab.

@@ -111,15 +111,18 @@ Public Class ctlRalleDorExplorer
         ' Skipping here keeps that from reordering the list while it is being walked.
         If m_bHistoryNavigate Then Exit Sub
 
+        ' After going back, the entries ahead of the pointer are dropped before the new front
+        ' entry is placed, so the item shown is at index 0.
+        If m_iHistoryPointer > 0 Then
+            m_objHistory.RemoveRange(0, m_iHistoryPointer)
+            m_iHistoryPointer = 0
+        End If
+
         If m_objHistory.Contains(objItem) Then
             m_objHistory.Remove(objItem)
         End If
 
         m_objHistory.Insert(0, objItem)
-        If m_iHistoryPointer > 0 Then
-            m_objHistory.RemoveRange(0, m_iHistoryPointer - 1)
-            m_iHistoryPointer = 0
-        End If
 
         ' Drops the oldest entries past index 19, so at most 20 are kept.
         While m_objHistory.Count > HISTORY_MAXSIZE

@@ -106,6 +106,8 @@ Partial Public Class ctlRalleDorNavigator
             Return CType(CByte(tbMain.SelectedIndex), eNavigatorTabs)
         End Get
         Set(value As eNavigatorTabs)
+            ' A tab that starts collapsed (Browse View, Help) is shown when it is asked for.
+            SetVisibility(tbMain.Items(value), True)
             tbMain.SelectedIndex = value
         End Set
     End Property

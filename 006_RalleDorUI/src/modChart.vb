@@ -3,7 +3,7 @@ Imports System.Windows.Media
 Imports System.Windows.Controls
 Imports System.Windows.Controls.DataVisualization.Charting.Primitives
 
-Module modChart
+Public Module modChart
 
     ''' <summary>
     ''' Paints the chart area grid, its border and the legend with one brush, transparent by

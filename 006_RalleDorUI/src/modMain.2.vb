@@ -166,7 +166,7 @@ Partial Module modMain
     ''' <summary>
     ''' Hidden keeps the element's layout space, Collapsed releases it; Hidden is the default.
     ''' </summary>
-    Friend Sub SetVisibility(ByVal objUIE As UIElement, ByVal bVisible As Boolean, Optional ByVal bCollapse As Boolean = False)
+    Public Sub SetVisibility(ByVal objUIE As UIElement, ByVal bVisible As Boolean, Optional ByVal bCollapse As Boolean = False)
         If bVisible = True Then
             objUIE.Visibility = Windows.Visibility.Visible
         Else
