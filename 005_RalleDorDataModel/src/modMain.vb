@@ -27,7 +27,7 @@ Module modMain
     Function GetImageFromResource(ByVal szAbsImagePath) As System.Windows.Media.ImageSource
         Dim szAssemblyName = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name
         Dim imageSourceConverter As System.Windows.Media.ImageSourceConverter = New System.Windows.Media.ImageSourceConverter()
-        Return imageSourceConverter.ConvertFromString(String.Format("pack://application:,,,/{0};component/{1}", szAssemblyName, szAbsImagePath))
+        Return imageSourceConverter.ConvertFromString(String.Format("pack://application:,,,/{0};component{1}", szAssemblyName, szAbsImagePath))
     End Function
 
     ''' <summary>

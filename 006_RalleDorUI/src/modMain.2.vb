@@ -30,7 +30,7 @@ Partial Module modMain
 
     Public Function GetImageFromResource(ByVal szAbsImagePath) As ImageSource
         Dim szAssemblyName As String = Assembly.GetExecutingAssembly().GetName().Name
-        Dim szFullRelativePath As String = String.Format("pack://application:,,,/{0};component/{1}", szAssemblyName, szAbsImagePath)
+        Dim szFullRelativePath As String = String.Format("pack://application:,,,/{0};component{1}", szAssemblyName, szAbsImagePath)
         Dim isc As New ImageSourceConverter
         Dim bi As ImageSource = Nothing
 
