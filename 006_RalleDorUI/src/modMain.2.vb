@@ -30,7 +30,7 @@ Partial Module modMain
 
     Public Function GetImageFromResource(ByVal szAbsImagePath) As ImageSource
         Dim szAssemblyName As String = Assembly.GetExecutingAssembly().GetName().Name
-        Dim szFullRelativePath As String = String.Format("pack://application:,,,/{0};component/{1}", szAssemblyName, szAbsImagePath)
+        Dim szFullRelativePath As String = String.Format("pack://application:,,,/{0};component{1}", szAssemblyName, szAbsImagePath)
         Dim isc As New ImageSourceConverter
         Dim bi As ImageSource = Nothing
 
@@ -166,7 +166,7 @@ Partial Module modMain
     ''' <summary>
     ''' Hidden keeps the element's layout space, Collapsed releases it; Hidden is the default.
     ''' </summary>
-    Friend Sub SetVisibility(ByVal objUIE As UIElement, ByVal bVisible As Boolean, Optional ByVal bCollapse As Boolean = False)
+    Public Sub SetVisibility(ByVal objUIE As UIElement, ByVal bVisible As Boolean, Optional ByVal bCollapse As Boolean = False)
         If bVisible = True Then
             objUIE.Visibility = Windows.Visibility.Visible
         Else
