@@ -43,7 +43,7 @@ Public Class clsEditorItemResizer
     ''' iDirX and iDirY are +1 where dragging right or down grows the item (right and bottom
     ''' handles) and -1 where it shrinks it (left and top handles).
     ''' </summary>
-    Private Sub ResizeItem(ByVal dChangeX As Double, ByVal dChangeY As Double, ByVal iDirX As Integer, ByVal iDirY As Integer)
+    Protected Overridable Sub ResizeItem(ByVal dChangeX As Double, ByVal dChangeY As Double, ByVal iDirX As Integer, ByVal iDirY As Integer)
         Dim objElement As FrameworkElement = TryCast(AdornedElement, FrameworkElement)
         If objElement Is Nothing Then Exit Sub
 
