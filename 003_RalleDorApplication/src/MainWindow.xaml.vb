@@ -265,15 +265,6 @@ Class MainWindow
 
 #Region "Trial menu"
 
-    ''' <summary>
-    ''' An unlocked licence has no trial to switch and nothing to upgrade.
-    ''' </summary>
-    Private Sub miTrial_SubmenuOpened(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles miTrial.SubmenuOpened
-        miTrialSwitch.IsEnabled = Not objLicense.Unlocked
-        miUpgrade.IsEnabled = Not objLicense.Unlocked
-        miManualUpgrade.IsEnabled = Not objLicense.Unlocked
-    End Sub
-
     Private Sub miTrialSwitch_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles miTrialSwitch.Click
         Dim objDialog As New TrialSwitch(objLicense.TrialDaysLeft, objLicense.TrialDaysTotal)
         objDialog.ShowDialog()
