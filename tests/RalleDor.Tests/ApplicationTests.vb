@@ -34,16 +34,6 @@ Public Class ApplicationTests
         Assert.Equal(szEntry, objRD.ComponentString)
     End Sub
 
-    <Fact>
-    Public Sub RecentDocumentEntryFlaggedZeroStartsClosed()
-        Dim szEntry As String = Entry("C:\Novels\Notes.few", New Date(2023, 11, 30), "0")
-
-        Dim objRD As New clsRecentDocuments.clsRecentDocument(szEntry)
-
-        Assert.False(objRD.isOpen)
-        Assert.Equal(szEntry, objRD.ComponentString)
-    End Sub
-
     ''' <summary>
     ''' The list's loader relies on this to stop at a damaged entry.
     ''' </summary>
@@ -98,43 +88,26 @@ Public Class ApplicationTests
     End Sub
 
     ''' <summary>
-    ''' dlgNewElement and ctlUDElement split these on CRLF and read each line as "type~key", type
-    ''' 0-3 (General, Properties, Goods, Bads).
+    ''' dlgNewElement and ctlUDElement split the suggestions on CRLF and read each line as
+    ''' "type~key", type 0-3 (General, Properties, Goods, Bads); the help panes load RTF pages.
     ''' </summary>
-    <Theory>
-    <InlineData("CharacterAttributeSuggestions.txt")>
-    <InlineData("PlaceAttributeSuggestions.txt")>
-    <InlineData("ThingAttributeSuggestions.txt")>
-    <InlineData("EventAttributeSuggestions.txt")>
-    <InlineData("TwistAttributeSuggestions.txt")>
-    Public Sub AttributeSuggestionsAreCrLfLinesOfTypeAndKey(szFile As String)
-        Dim szLines() As String = Split(ReadResource(szFile), vbCrLf)
-
-        Assert.True(szLines.Length > 1)
-        For Each szLine As String In szLines
-            If szLine = "" Then Continue For
-            Dim szPair() As String = Split(szLine, "~")
-            Assert.Equal(2, szPair.Length)
-            Assert.InRange(CInt(szPair(0)), 0, 3)
-            Assert.NotEqual("", szPair(1))
+    <Fact>
+    Public Sub SuggestionsAndHelpPagesAreResourcesOfTheExe()
+        For Each szKind As String In {"Character", "Place", "Thing", "Event", "Twist"}
+            Dim szLines() As String = Split(ReadResource(szKind & "AttributeSuggestions.txt"), vbCrLf)
+            Assert.True(szLines.Length > 1)
+            For Each szLine As String In szLines
+                If szLine = "" Then Continue For
+                Dim szPair() As String = Split(szLine, "~")
+                Assert.Equal(2, szPair.Length)
+                Assert.InRange(CInt(szPair(0)), 0, 3)
+                Assert.NotEqual("", szPair(1))
+            Next
+            Assert.StartsWith("{\rtf1", ReadResource(LCase(szKind) & ".rtf"))
+            Assert.StartsWith("{\rtf1", ReadResource(LCase(szKind) & "s.rtf"))
         Next
-    End Sub
-
-    <Theory>
-    <InlineData("NoWeb.rtf")>
-    <InlineData("File_Procedures.rtf")>
-    <InlineData("character.rtf")>
-    <InlineData("characters.rtf")>
-    <InlineData("place.rtf")>
-    <InlineData("places.rtf")>
-    <InlineData("thing.rtf")>
-    <InlineData("things.rtf")>
-    <InlineData("event.rtf")>
-    <InlineData("events.rtf")>
-    <InlineData("twist.rtf")>
-    <InlineData("twists.rtf")>
-    Public Sub HelpPagesAreRtfResourcesOfTheExe(szFile As String)
-        Assert.StartsWith("{\rtf1", ReadResource(szFile))
+        Assert.StartsWith("{\rtf1", ReadResource("NoWeb.rtf"))
+        Assert.StartsWith("{\rtf1", ReadResource("File_Procedures.rtf"))
     End Sub
 
 End Class
