@@ -188,6 +188,10 @@ Public Class ctlUDContainer
             Call Dispatcher.BeginInvoke(DispatcherPriority.Normal, New m_objThisTabChangeTimer_ElapsedDelegate(AddressOf m_objThisTabChangeTimer_Elapsed))
         End If
     End Sub
+    Private Sub objThoughts_HasChanged() Handles objThoughts.HasChanged
+        m_objItem.SetChanged()
+    End Sub
+
     Private Sub objThoughts_ThoughtRedirectRequest(objThought As DataModel.UDThought) Handles objThoughts.ThoughtRedirectRequest
         RaiseEvent ItemSelected(objThought) 'send back up to the listviewitem that had initiated..
     End Sub
