@@ -20,6 +20,7 @@ Class MainWindow
         Dim objGlobalTheme As New clsTheme
         objExplorer.SetStatics(objGlobalTheme, WEBSITE)
         miTheme.ItemsSource = objGlobalTheme.objChoices
+        AddHandler objExplorer.objExplorer.objUDocs.CollectionChanged, AddressOf objUDocs_CollectionChanged
 
     End Sub
 
@@ -69,13 +70,16 @@ Class MainWindow
 #Region "Documents"
 
     ''' <summary>
-    ''' Puts the document into the explorer and answers its tree menu's save, publish and close.
+    ''' Answers the tree menu's save, publish and close of every document that joins the explorer,
+    ''' whatever brought it in (a backup restore adds it there itself).
     ''' </summary>
-    Private Sub AddDocument(ByVal objUDoc As UDContainer)
-        AddHandler objUDoc.SaveDocumentRequest, Sub() SaveDocument(objUDoc, False)
-        AddHandler objUDoc.PublishDocumentRequest, Sub() PublishDocument(objUDoc)
-        AddHandler objUDoc.CloseDocumentRequest, Sub() CloseDocument(objUDoc)
-        objExplorer.AddUDoc(objUDoc)
+    Private Sub objUDocs_CollectionChanged(ByVal sender As Object, ByVal e As Specialized.NotifyCollectionChangedEventArgs)
+        If e.Action <> Specialized.NotifyCollectionChangedAction.Add Then Exit Sub
+        For Each objUDoc As UDContainer In e.NewItems
+            AddHandler objUDoc.SaveDocumentRequest, Sub() SaveDocument(objUDoc, False)
+            AddHandler objUDoc.PublishDocumentRequest, Sub() PublishDocument(objUDoc)
+            AddHandler objUDoc.CloseDocumentRequest, Sub() CloseDocument(objUDoc)
+        Next
     End Sub
 
     ''' <summary>
@@ -97,15 +101,22 @@ Class MainWindow
             Return False
         End If
 
-        AddDocument(objUDoc)
+        objExplorer.AddUDoc(objUDoc)
         objRecentDocuments.DocumentOpened(objUDoc)
         Return True
     End Function
 
     Private Function SaveDocument(ByVal objUDoc As UDContainer, ByVal bSaveAs As Boolean) As Boolean
+        Dim szOldFilePath As String = objUDoc.FilePath
         If objUDocHandler.Save(objUDoc, bSaveAs) = False Then Return False
         ' A new document whose Save As was cancelled still has no file.
         If objUDoc.FilePath <> "" Then objRecentDocuments.DocumentSaved(objUDoc)
+        ' After a Save As to another file, the old file is no longer open at the next start.
+        If szOldFilePath <> "" And szOldFilePath <> objUDoc.FilePath Then
+            For Each objRD As clsRecentDocuments.clsRecentDocument In objRecentDocuments.objList
+                If objRD.FilePath = szOldFilePath Then objRecentDocuments.DocumentClosed(objRD)
+            Next
+        End If
         Return True
     End Function
 
@@ -143,7 +154,7 @@ Class MainWindow
 
     Private Sub ImportDocument(ByVal szFileDescription As String, ByVal szFileExtension As String)
         Dim objUDoc As UDContainer = objUDocHandler.ImportFile(szFileDescription, szFileExtension)
-        If objUDoc IsNot Nothing Then AddDocument(objUDoc)
+        If objUDoc IsNot Nothing Then objExplorer.AddUDoc(objUDoc)
     End Sub
 
 #End Region
@@ -186,13 +197,13 @@ Class MainWindow
 #Region "File menu"
 
     Private Sub miNew_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles miNew.Click
-        AddDocument(objUDocHandler.GetNewUDoc())
+        objExplorer.AddUDoc(objUDocHandler.GetNewUDoc())
     End Sub
 
     Private Sub miNewNovelWizard_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles miNewNovelWizard.Click
         Dim objDialog As New NewNovelWizard
         objDialog.ShowDialog()
-        If objDialog.objUDoc IsNot Nothing Then AddDocument(objDialog.objUDoc)
+        If objDialog.objUDoc IsNot Nothing Then objExplorer.AddUDoc(objDialog.objUDoc)
     End Sub
 
     Private Sub miOpen_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles miOpen.Click

@@ -40,7 +40,8 @@ Public Class SaveAll
             If ctlDoc.IsChecked = True Then
                 'Change the document depending on what is being saved
                 ctlDoc.IsSelected = True
-                If objUDocHandler.Save(ctlDoc.objDoc, False) = True Then
+                ' A new document whose Save As was cancelled still has no file.
+                If objUDocHandler.Save(ctlDoc.objDoc, False) = True AndAlso ctlDoc.objDoc.FilePath <> "" Then
                     'This variant of the function triggers the doc to be highlighted in the
                     'recents
                     objRecentDocuments.DocumentSaved(objSelectedUDoc)
