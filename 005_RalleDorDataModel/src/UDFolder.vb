@@ -54,6 +54,9 @@ Public Class UDFolder
 
             Case eChildType.Thing
                 objNewItem = New UDThing("New Thing", Me)
+
+            Case eChildType.Milepost
+                objNewItem = New UDMilepost("New Milepost", Me)
         End Select
 
         Me.objChildren.Add(objNewItem)

@@ -89,7 +89,15 @@ Public Class UDThought : Inherits UDObject
 
     End Sub
 
+    ''' <summary>
+    ''' Copies a canvas with children into a new free thought of the document, as hiving does; an
+    ''' empty canvas adds nothing.
+    ''' </summary>
     Public Function ConvertToFreeThought() As Boolean
+        If CanvasChildrenCount <= 0 Then Return True
+        Dim objNewThought As UDThought = objDocument.objThoughts.AddThought(txtName, False, False)
+        If objNewThought Is Nothing Then Return False
+        objNewThought.CopyValuesFromAnother(Me)
         Return True
     End Function
 

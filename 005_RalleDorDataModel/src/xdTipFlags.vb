@@ -1,7 +1,7 @@
 ''' <summary>
-''' One-time hints of the model's views, kept as bits of the UI's My.Settings.TipFlags beside
-''' the bits of clsTips.eTip (1 to 16384), so each member takes a bit that eTip does not use.
+''' One-time hints of the model's views, kept as bits of the UI's My.Settings.TipFlags. Each
+''' shares the bit that clsTips.eTip keeps for the same tip, so Tips On and Tips Off reach it too.
 ''' </summary>
 Public Enum xdTipFlags As ULong
-    NewProjectThoughtDisplay = 32768
+    NewProjectThoughtDisplay = 8192
 End Enum

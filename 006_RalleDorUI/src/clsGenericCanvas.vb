@@ -43,6 +43,8 @@ Public Class clsGenericCanvas
     Public Sub New()
 
         AllowDrop = True
+        ' Editing an item's text changes the canvas.
+        Me.AddHandler(Primitives.TextBoxBase.TextChangedEvent, New TextChangedEventHandler(AddressOf Child_Changed))
 
 
     End Sub
@@ -560,6 +562,7 @@ Public Class clsGenericCanvas
         MyBase.OnPreviewMouseUp(e)
 
         ' Uses the Preview event so the drag ends even when a child handles the mouse-up itself.
+        If isDragInProgress Then RaiseEvent HasChanged()
         isDragInProgress = False
 
     End Sub
@@ -743,6 +746,7 @@ Public Class clsGenericCanvas
     Friend Sub DeleteChild(ByVal objChild As clsThoughtCanvasChild)
         objChild.Mode = clsThoughtCanvasChild.eMode.Still
         Children.Remove(objChild)
+        RaiseEvent HasChanged()
     End Sub
 
     Private Sub CreateChildResizer(ByVal objChild As clsThoughtCanvasChild)
@@ -756,8 +760,14 @@ Public Class clsGenericCanvas
         End If
 
         m_objResizer = New clsChildResizer(objChild)
+        ' The resizer sits in the adorner layer, outside the canvas, so its thumbs report here.
+        m_objResizer.AddHandler(Primitives.Thumb.DragCompletedEvent, New Primitives.DragCompletedEventHandler(AddressOf Child_Changed))
         objAdornerLayer.Add(m_objResizer)
 
+    End Sub
+
+    Private Sub Child_Changed(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        RaiseEvent HasChanged()
     End Sub
 
     Private Sub KillChildResizer()

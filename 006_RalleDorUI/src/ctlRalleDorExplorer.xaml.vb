@@ -154,8 +154,9 @@ Public Class ctlRalleDorExplorer
                 End If
 
                 ' A thought is stored in history in place of its parent when the thought tab was
-                ' active, so restoring it selects the parent and reopens that tab.
-                If TypeOf objItem Is UDThought Then
+                ' active, so restoring it selects the parent and reopens that tab. A free thought
+                ' is a tree item of its own and is restored as one.
+                If TypeOf objItem Is UDThought AndAlso Not TypeOf objItem.objParent Is UDThoughts Then
                     If objItem.objParent IsNot objSelectedItem Then
                         objItem.objParent.IsSelected = True
                     End If
@@ -193,7 +194,7 @@ Public Class ctlRalleDorExplorer
                     objItem.IsSelected = True
                 End If
 
-                If TypeOf objItem Is UDThought Then
+                If TypeOf objItem Is UDThought AndAlso Not TypeOf objItem.objParent Is UDThoughts Then
                     If objItem.objParent IsNot objSelectedItem Then
                         objItem.objParent.IsSelected = True
                     End If

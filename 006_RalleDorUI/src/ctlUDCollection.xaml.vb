@@ -102,6 +102,10 @@ Partial Public Class ctlUDCollection
     Friend Sub PushToObject() Handles m_objItem.GiveMeYourDataRequest
         objThoughts.SyncToThoughtObject()
     End Sub
+
+    Private Sub objThoughts_HasChanged() Handles objThoughts.HasChanged
+        m_objItem.SetChanged()
+    End Sub
 #End Region
     Public Event AddToHistory(ByVal objItem As UDObject, ByVal TabIndex As Short)
 

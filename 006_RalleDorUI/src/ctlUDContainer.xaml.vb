@@ -77,6 +77,9 @@ Public Class ctlUDContainer
         If bTranslucent = True Then eStyle += 2
 
         I = New ctlListViewItem(objItem, eStyle, szNameOverride)
+        ' ListItemItemSelected opens a thought's owner on its thought tab; the item must not also
+        ' select the thought itself, which is no item of the tree.
+        If TypeOf objItem Is UDThought Then I.IsSelectOnClick = False
         AddHandler I.ItemSelected, AddressOf ListItemItemSelected
         wpChildren.Children.Add(I)
     End Sub

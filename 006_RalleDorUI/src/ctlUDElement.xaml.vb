@@ -85,6 +85,10 @@ Public Class ctlUDElement
         objThoughts.SyncToThoughtObject()
     End Sub
 
+    Private Sub objThoughts_HasChanged() Handles objThoughts.HasChanged
+        m_objItem.SetChanged()
+    End Sub
+
     Public WriteOnly Property Restricted() As Boolean
         Set(ByVal value As Boolean)
             objThoughts.Restricted = value

@@ -80,6 +80,10 @@ Public Class ctlUDElements
         objThoughts.SyncToThoughtObject()
     End Sub
 
+    Private Sub objThoughts_HasChanged() Handles objThoughts.HasChanged
+        m_objItem.SetChanged()
+    End Sub
+
     Private Sub tbMain_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles tbMain.SelectionChanged
         ' SelectionChanged bubbles up from selectors inside the tabs, so only this TabControl's
         ' own changes are handled.

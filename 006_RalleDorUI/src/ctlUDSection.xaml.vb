@@ -97,6 +97,17 @@ Public Class ctlUDSection
     End Sub
 
 
+    ''' <summary>
+    ''' Typing in the prose or the notes marks the document changed; the editors' find boxes do not.
+    ''' </summary>
+    Private Sub Editor_TextChanged(ByVal sender As Object, ByVal e As TextChangedEventArgs)
+        If TypeOf e.OriginalSource Is RichTextBox Then m_objItem.SetChanged()
+    End Sub
+
+    Private Sub objThoughts_HasChanged() Handles objThoughts.HasChanged
+        m_objItem.SetChanged()
+    End Sub
+
     Private Sub objProse_TakeSnapshotRequest() Handles objProse.TakeSnapshotRequest
         ' Editor content is copied into the item first so the snapshot holds what is currently on
         ' screen.

@@ -132,6 +132,10 @@ Public Class ctlUDWriting
         Me.objThoughts.SyncToThoughtObject()
     End Sub
 
+    Private Sub objThoughts_HasChanged() Handles objThoughts.HasChanged
+        m_objItem.SetChanged()
+    End Sub
+
     ''' <summary>
     ''' The value is not kept here; setting it only rebinds everything, which also redraws the
     ''' graphs.
