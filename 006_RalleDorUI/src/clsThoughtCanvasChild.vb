@@ -259,7 +259,6 @@ Public Class clsThoughtCanvasChild
     End Sub
 #End Region
 
-    Private m_pPos As System.Windows.Point
     ''' <summary>
     ''' The getter reads where the child stands now, so it also follows ReadXML, drags and
     ''' resizes, which set Canvas.Left and Canvas.Top directly.
@@ -269,9 +268,8 @@ Public Class clsThoughtCanvasChild
             Return New Point(Canvas.GetLeft(Me), Canvas.GetTop(Me))
         End Get
         Set(value As Point)
-            m_pPos = value
-            Canvas.SetLeft(Me, m_pPos.X)
-            Canvas.SetTop(Me, m_pPos.Y)
+            Canvas.SetLeft(Me, value.X)
+            Canvas.SetTop(Me, value.Y)
         End Set
     End Property
 

@@ -1,4 +1,4 @@
-Imports System.Reflection
+Imports System.Windows.Media
 Imports System.Windows.Media.Imaging
 
 ''' <summary>
@@ -11,14 +11,8 @@ Public Class clsWPFImageHandler
     ''' Loads an image resource of this assembly. szPath is relative to the project root, with or
     ''' without a leading "/". A frozen bitmap can be shared by every canvas that paints it.
     ''' </summary>
-    Public Function GetBitMapImageFromResourceFile(ByVal szPath As String, ByVal bFreeze As Boolean) As BitmapImage
-        Dim szAssemblyName As String = Assembly.GetExecutingAssembly().GetName().Name
-        Dim objImage As New BitmapImage
-        objImage.BeginInit()
-        objImage.UriSource = New Uri(String.Format("pack://application:,,,/{0};component/{1}", szAssemblyName, szPath.TrimStart("/"c)))
-        objImage.CacheOption = BitmapCacheOption.OnLoad
-        objImage.EndInit()
-
+    Public Function GetBitMapImageFromResourceFile(ByVal szPath As String, ByVal bFreeze As Boolean) As ImageSource
+        Dim objImage As ImageSource = GetImageFromResource("/" & szPath.TrimStart("/"c))
         If bFreeze Then objImage.Freeze()
         Return objImage
     End Function
