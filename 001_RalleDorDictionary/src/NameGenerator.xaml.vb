@@ -321,30 +321,31 @@ Partial Public Class NameGeneratorControl
     Private Function _LoadDBFile(ByVal szFile As String, ByRef objCollection As List(Of String)) As Boolean
         Try
             Dim szLine As String
+            objCollection.Clear()
 
             Dim assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
             Dim szAsm As String = assembly.GetName.Name.ToString
             Dim stream As System.IO.Stream = assembly.GetManifestResourceStream(szAsm & "." & szFile)
             If stream IsNot Nothing Then
                 ' The name files are read as UTF-8.
-                Dim objReader As System.IO.StreamReader = New System.IO.StreamReader(stream, System.Text.Encoding.UTF8)
+                Using objReader As System.IO.StreamReader = New System.IO.StreamReader(stream, System.Text.Encoding.UTF8)
 
-                While objReader.EndOfStream() = False
-                    szLine = objReader.ReadLine()
-                    szLine = Trim(szLine)
-                    szLine = LCase(szLine)
-                    ' An empty line throws here, and the load reports False.
-                    szLine = UCase(szLine.Substring(0, 1)) & szLine.Substring(1)
-                    objCollection.Add(szLine)
-                End While
-                objReader.Close()
+                    While objReader.EndOfStream() = False
+                        szLine = objReader.ReadLine()
+                        szLine = Trim(szLine)
+                        szLine = LCase(szLine)
+                        ' An empty line throws here, and the load reports False.
+                        szLine = UCase(szLine.Substring(0, 1)) & szLine.Substring(1)
+                        objCollection.Add(szLine)
+                    End While
+                End Using
 
                 Return True
             End If
         Catch ex As Exception
             Return False
         End Try
-        Return True
+        Return False
     End Function
 
     Private Sub btSearch_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btSearch.Click
