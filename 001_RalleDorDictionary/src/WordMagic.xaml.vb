@@ -42,7 +42,7 @@ Public Class WordMagic
 
             For Each s As String In vecRhyme
 
-                If ResultList.Items.Contains(s) Then Continue For
+                If ResultList.Items.Cast(Of ListBoxItem)().Any(Function(x) CStr(x.Content) = s) Then Continue For
                 Dim itm As New ListBoxItem
                 itm.Content = s
                 ResultList.Items.Add(itm)
