@@ -104,26 +104,27 @@ Public Class clsCharacterNameDictionary
     Private Function _LoadPersonFile(ByVal szFile As String, ByRef objCollection As Collection) As Boolean
         Try
             Dim szLine As String
+            objCollection.Clear()
 
             Dim assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
             Dim szAsm As String = assembly.GetName.Name.ToString
             ' Resources are looked up as the assembly name, a dot and the file name.
             Dim stream As System.IO.Stream = assembly.GetManifestResourceStream(szAsm & "." & szFile)
             If stream IsNot Nothing Then
-                Dim objReader As System.IO.StreamReader = New System.IO.StreamReader(stream)
+                Using objReader As System.IO.StreamReader = New System.IO.StreamReader(stream)
 
-                While objReader.EndOfStream() = False
-                    szLine = objReader.ReadLine()
-                    ' Trims the line and capitalises only the first letter, so " SMITH" becomes
-                    ' "Smith".
-                    szLine = Trim(szLine)
-                    szLine = LCase(szLine)
-                    ' An empty line makes Substring throw, so the whole file reports failure and
-                    ' keeps the names added before it.
-                    szLine = UCase(szLine.Substring(0, 1)) & szLine.Substring(1)
-                    objCollection.Add(szLine)
-                End While
-                objReader.Close()
+                    While objReader.EndOfStream() = False
+                        szLine = objReader.ReadLine()
+                        ' Trims the line and capitalises only the first letter, so " SMITH" becomes
+                        ' "Smith".
+                        szLine = Trim(szLine)
+                        szLine = LCase(szLine)
+                        ' An empty line makes Substring throw, so the whole file reports failure and
+                        ' keeps the names added before it.
+                        szLine = UCase(szLine.Substring(0, 1)) & szLine.Substring(1)
+                        objCollection.Add(szLine)
+                    End While
+                End Using
 
                 Return True
             End If
