@@ -95,10 +95,10 @@ Public Class clsReadabilityCalculator
             dblTemp = (sAverageWordsPerSentance + dPercentageWordsWith3Syllables) * 0.4
             sGunningFogScore = Math.Round(dblTemp, 1)
 
-            dblTemp = (5.89 * (iLetterCount / iWordCount)) - (0.3 * (iSentanceCount / iWordCount)) - 15.8
+            dblTemp = (5.89 * (iLetterCount / iWordCount)) - (0.3 * ((iSentanceCount / iWordCount) * 100)) - 15.8
             sColemanLiauIndex = Math.Round(dblTemp, 1)
 
-            dblTemp = 1.043 * Math.Sqrt(dPercentageWordsWith3Syllables * (30 / iSentanceCount) + 3.1291)
+            dblTemp = 1.043 * Math.Sqrt(iWordsWith3OrMore * (30 / iSentanceCount)) + 3.1291
             sSmogIndex = Math.Round(dblTemp, 1)
 
             dblTemp = (4.71 * (iLetterCount / iWordCount)) + (0.5 * (iWordCount / iSentanceCount)) - 21.43

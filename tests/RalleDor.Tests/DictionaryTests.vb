@@ -196,10 +196,10 @@ Public Class DictionaryTests
         Assert.Equal(2.6F, objCalc.sFleschKincaidGradeLevel)
         ' (3.5 + 100/7) * 0.4 = 7.114
         Assert.Equal(7.1F, objCalc.sGunningFogScore)
-        ' 5.89 * 28/7 - 0.3 * 2/7 - 15.8 = 7.674
-        Assert.Equal(7.7F, objCalc.sColemanLiauIndex)
-        ' 1.043 * Sqrt(100/7 * 30/2 + 3.1291) = 15.379
-        Assert.Equal(15.4F, objCalc.sSmogIndex)
+        ' 5.89 * 28/7 - 0.3 * (2/7 * 100) - 15.8 = -0.811
+        Assert.Equal(-0.8F, objCalc.sColemanLiauIndex)
+        ' 1.043 * Sqrt(1 * 30/2) + 3.1291 = 7.169
+        Assert.Equal(7.2F, objCalc.sSmogIndex)
         ' 4.71 * 28/7 + 0.5 * 7/2 - 21.43 = -0.84
         Assert.Equal(-0.8F, objCalc.sAutomatedIndex)
     End Sub
