@@ -415,12 +415,12 @@ Public Class clsWordDictionary
     ''' <summary>
     ''' Overwrites the count and offsets at the start of the record in place. The new list must have
     ''' the same count as the stored one, or the following fields are overwritten. Open gives a
-    ''' read-only stream, so the file must already be open for writing.
+    ''' read-only stream, so a stream already opened by Open cannot be written here.
     ''' </summary>
     Public Sub SetMeaningFileRecordSimilars(ByVal lFPRecord As Long, ByVal lFPSimilars As Collection)
 
         If (m_fsMeaningFile Is Nothing) Then
-            Open()
+            _OpenMeaningFile()
         End If
 
         Dim objBinWriter As New IO.BinaryWriter(m_fsMeaningFile)
@@ -495,7 +495,7 @@ Public Class clsWordDictionary
                         objRhymingWordLookup = m_objWordLookups.Item("i" & szRhymingWord)
 
                         ' if new relationship then add it to the list
-                        If (objWordLookup.objRhymingIds.Contains(objRhymingWordLookup.id) = False) Then
+                        If (_ContainsId(objWordLookup.objRhymingIds, objRhymingWordLookup.id) = False) Then
                             objWordLookup.objRhymingIds.Add(objRhymingWordLookup.id)
                         End If
                     End If
@@ -533,5 +533,13 @@ Public Class clsWordDictionary
         sWriter.Close()
 
     End Sub
+
+    Private Function _ContainsId(ByVal objIds As Collection, ByVal lId As Long) As Boolean
+        Dim lExisting As Long
+        For Each lExisting In objIds
+            If (lExisting = lId) Then Return True
+        Next
+        Return False
+    End Function
 #End Region
 End Class
