@@ -45,7 +45,7 @@ Public Class FlowDocumentPlainPageViewControl
             objClone = fH.CloneFlowDocumentObject(objOrg)
             dvMain.Document = objClone
             ' Hyperlink.Click bubbles, so one handler on the document catches every link in it.
-            objClone.AddHandler(wDocuments.Hyperlink.ClickEvent, New System.Windows.RoutedEventHandler(AddressOf HyperlinkClick))
+            If objClone IsNot Nothing Then objClone.AddHandler(wDocuments.Hyperlink.ClickEvent, New System.Windows.RoutedEventHandler(AddressOf HyperlinkClick))
 
             ' When the clone is Nothing, the viewer stays hidden and m_iPage and the cached page
             ' text keep their old values.
@@ -204,6 +204,7 @@ Public Class FlowDocumentPlainPageViewControl
             End If
 
             m_isTestData = bValue
+            m_szPageText = ""
 
         End Set
     End Property
@@ -293,10 +294,10 @@ Public Class FlowDocumentPlainPageViewControl
                     i = i + 1
                 End While
 
-				' On this path the viewer stays on the next page, because PreviousPage is only
-				' called below.
+				' Both paths call PreviousPage, so the viewer returns to this page.
 				If (docpage Is DocumentPage.Missing) Then
 					m_szPageText = ""
+					dvMain.PreviousPage()
 					Exit Sub
 				Else
 					tpNext = paginator.GetPagePosition(dvMain.PageViews(0).DocumentPage)
@@ -324,6 +325,8 @@ Public Class FlowDocumentPlainPageViewControl
     ''' PageCount of 0 is treated as valid.
     ''' </summary>
     Sub PageForward(Optional ByVal iPages As Integer = 1)
+
+        m_szPageText = ""
 
         For x As Integer = 1 To iPages
 
@@ -363,6 +366,8 @@ Public Class FlowDocumentPlainPageViewControl
     ''' Going to 0 or below hides the viewer while m_iPage keeps counting down.
     ''' </summary>
     Sub PageBack(Optional ByVal iPages As Integer = 1)
+
+        m_szPageText = ""
 
         For x As Integer = 1 To iPages
 
@@ -493,6 +498,7 @@ Public Class FlowDocumentPlainPageViewControl
         ' Retrieve navigated Uri property
         Dim hyperLink As Hyperlink = CType(e.Source, Hyperlink)
         Dim clickedUri As Uri = hyperLink.NavigateUri
+        If clickedUri Is Nothing Then Exit Sub
 
         RaiseEvent HyperlinkClicked(clickedUri.OriginalString)
 
