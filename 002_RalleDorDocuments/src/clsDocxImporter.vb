@@ -21,9 +21,13 @@ Public Class clsDocxImporter
 			Dim partUri     As Uri
 			Dim documentPart As PackagePart
 			objPackage = Package.Open(szFilename)
-			partUri = New Uri("/word/document.xml", UriKind.Relative)
-			documentPart = objPackage.GetPart(partUri)
-			xdoc = XElement.Load(New IO.StreamReader(documentPart.GetStream))
+			Using objPackage
+				partUri = New Uri("/word/document.xml", UriKind.Relative)
+				documentPart = objPackage.GetPart(partUri)
+				Using srDocument As New IO.StreamReader(documentPart.GetStream)
+					xdoc = XElement.Load(srDocument)
+				End Using
+			End Using
 		Catch ex As Exception
 			Return Nothing
 		End Try
@@ -52,7 +56,7 @@ Public Class clsDocxImporter
 
 			If enumeratedFontSizeData IsNot Nothing Then
 				' A non-numeric value throws here, outside the Try above.
-				fdRun.FontSize = Double.Parse(enumeratedFontSizeData.Value)
+				fdRun.FontSize = Double.Parse(enumeratedFontSizeData.Value) / 2 * 96 / 72
 			End If
 
 			fdParagraph.Inlines.Add(fdRun)
