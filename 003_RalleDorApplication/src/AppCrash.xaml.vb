@@ -46,9 +46,10 @@ Partial Class AppCrash
             Dim szURL As String = CRASHPAGE & "?lc=" & objLicense.LicenseCode & "&s=" & CInt(objLicense.State) & "&t=" & objTheme.idChoice & "&v=" & GetVersionNumber()
 
             ' "&" and "?" in the error text would break the query string, so they are swapped for
-            ' "~amp;" and "~qum;". Other characters are sent unchanged.
+            ' "~amp;" and "~qum;". The result is then URL-encoded.
             Dim szError As String = Replace(My.Settings.txtCrashError, "&", "~amp;")
             szError = Replace(szError, "?", "~qum;")
+            szError = Uri.EscapeDataString(szError)
 
             szURL &= "&e=" & szError
 
@@ -69,6 +70,10 @@ Partial Class AppCrash
     ''' </summary>
     Private Sub wb_Navigated(sender As Object, e As System.Windows.Navigation.NavigationEventArgs) Handles wb.Navigated
         Try
+            If m_objTimer IsNot Nothing Then
+                m_objTimer.Stop()
+                m_objTimer.Dispose()
+            End If
             Me.Close()
         Catch ex As Exception
 
@@ -82,7 +87,7 @@ Partial Class AppCrash
             ' Timers.Timer raises Elapsed on a thread-pool thread. Closing the window must happen
             ' on the dispatcher thread, so the call is queued there.
             If Me.Dispatcher.Thread.ManagedThreadId <> Thread.CurrentThread.ManagedThreadId Then _
-            Me.Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Normal, New m_objTimer_CompletedDelegate(AddressOf m_objTimer_Completed))
+            Me.Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Normal, New m_objTimer_CompletedDelegate(AddressOf m_objTimer_Completed)) : Exit Sub
 
             m_objTimer.Stop()
             Me.Close()
