@@ -86,7 +86,7 @@ Public Class clsFile
 
         Try
             If stream Is Nothing = False Then
-                Dim byData(CInt(stream.Length)) As Byte
+                Dim byData(CInt(stream.Length) - 1) As Byte
                 stream.Read(byData, 0, CInt(Fix(stream.Length)))
                 stream.Close()
                 Return byData
