@@ -7,17 +7,18 @@ Public Class clsPrinting
         '-- get the list of Print Queues
         '-- DO NOT FORGET to add a reference 
         '-- to the .NET assembly System.Printing
-        Dim PrintServer As New LocalPrintServer
-        Dim Queues As PrintQueueCollection = PrintServer.GetPrintQueues()
+        Using PrintServer As New LocalPrintServer
+            Dim Queues As PrintQueueCollection = PrintServer.GetPrintQueues()
 
-        Dim ls As New List(Of clsPrintQueue)
-        Dim cpq As clsPrintQueue
-        'Format the results the way we want it instead of how it comes out
-        For Each pqTemp As PrintQueue In Queues
-            cpq = New clsPrintQueue(pqTemp.Name, pqTemp)
-            ls.Add(cpq)
-        Next
-        Return ls
+            Dim ls As New List(Of clsPrintQueue)
+            Dim cpq As clsPrintQueue
+            'Format the results the way we want it instead of how it comes out
+            For Each pqTemp As PrintQueue In Queues
+                cpq = New clsPrintQueue(pqTemp.Name, pqTemp)
+                ls.Add(cpq)
+            Next
+            Return ls
+        End Using
     End Function
 
     Public Function GetDefaultPrinterName() As String
@@ -38,8 +39,9 @@ Public Class clsPrinting
     Public Function GetDefaultPrinterQueue() As PrintQueue
         '-- this will not work if Windows is set to save the last active printer automatically
         '-- or in some plug-n-play cases
-        Dim PrintServer As New LocalPrintServer
-        Return PrintServer.DefaultPrintQueue
+        Using PrintServer As New LocalPrintServer
+            Return PrintServer.DefaultPrintQueue
+        End Using
     End Function
 
 End Class
