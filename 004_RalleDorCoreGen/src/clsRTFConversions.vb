@@ -28,14 +28,21 @@ Public Class clsRTFConversions
         Dim fRatio As Single
         fRatio = img.Width / img.Height
         Dim scaledBitMap As New System.Drawing.Bitmap(img, iWidth, CInt(iWidth / fRatio))
+        img.Dispose()
+        ms.Dispose()
         img = scaledBitMap
         Dim RTF As New System.Windows.Forms.RichTextBox
         RTF.Rtf = szRTF
         iStart = InStr(RTF.Text, szFind)
+        If iStart = 0 Then
+            img.Dispose()
+            Return RTF.Rtf
+        End If
         RTF.Select(iStart - 1, szFind.Length)
         ioData = System.Windows.Forms.Clipboard.GetDataObject
         System.Windows.Forms.Clipboard.SetImage(img)
         RTF.Paste()
+        img.Dispose()
         If Not ioData Is Nothing Then
             System.Windows.Forms.Clipboard.SetDataObject(ioData)
         End If
@@ -46,14 +53,17 @@ Public Class clsRTFConversions
         Dim RTF As New System.Windows.Forms.RichTextBox
         RTF.Rtf = szRTF
         Dim iStart As Integer = InStr(RTF.Text, szFind)
+        If iStart = 0 Then
+            Return RTF.Rtf
+        End If
         RTF.Select(iStart - 1, szFind.Length)
         RTF.SelectedText = szReplace
 
         Dim iStartBTagStart As Integer
         Dim iStartBTagEnd As Integer
 
-        iStartBTagStart = InStr(iStart - 1, RTF.Text, "<b>")
-        iStartBTagEnd = InStr(iStart - 1, RTF.Text, "</b>")
+        iStartBTagStart = InStr(Math.Max(iStart - 1, 1), RTF.Text, "<b>")
+        iStartBTagEnd = InStr(Math.Max(iStart - 1, 1), RTF.Text, "</b>")
         Do While iStartBTagStart > 0 And iStartBTagEnd > 0 And iStartBTagEnd < szReplace.Length + iStart
             RTF.Select(iStartBTagStart - 1, iStartBTagEnd - iStartBTagStart)
             RTF.SelectionFont = New System.Drawing.Font(RTF.SelectionFont, System.Drawing.FontStyle.Bold)
@@ -80,6 +90,8 @@ Public Class clsRTFConversions
         szTempText = ConvertRTFToText(szRTF)
 
         szTempText = Replace(szTempText, vbCrLf, " ")
+        szTempText = Replace(szTempText, vbLf, " ")
+        szTempText = Replace(szTempText, vbCr, " ")
         szTempText = Replace(szTempText, ".", " ")
         szTempText = Replace(szTempText, ",", " ")
         szTempText = Replace(szTempText, ":", " ")
