@@ -20,8 +20,15 @@ Public Class clsSound
         SND_FILENAME = &H20000 '/ name Is file name
         SND_RESOURCE = &H40004 '/ name Is resource name Or atom
     End Enum
+    Private Shared hBuffer As GCHandle
+    Private Shared ReadOnly oBufferLock As New Object
     Public Sub PlaySound(ByVal byData As Byte())
-        PlaySound(byData, Nothing, CType(Flags.SND_ASYNC Or Flags.SND_MEMORY, Integer))
+        SyncLock oBufferLock
+            PlaySound(Nothing, 0, 0)
+            If hBuffer.IsAllocated Then hBuffer.Free()
+            If byData IsNot Nothing Then hBuffer = GCHandle.Alloc(byData, GCHandleType.Pinned)
+            PlaySound(byData, Nothing, CType(Flags.SND_ASYNC Or Flags.SND_MEMORY, Integer))
+        End SyncLock
     End Sub
     Public Sub PlayEmbeddedSound(ByVal szSoundFile As String)
         Dim oFile As New clsFile
