@@ -184,9 +184,9 @@ Public Class clsTheme
         NotifyPropertyChanged("isDarkTheme")
         ColorVeryDark = objChoice.rgbVeryDark.ToColor()
         NotifyPropertyChanged("ColorVeryDark")
-        ' Each channel starts at the lower of the two values, whichever end it comes from. For
+        ' Each channel starts at VeryDark and moves toward VeryLight by the given fraction. For
         ' Metallic red, 164 + (200 - 164) * 0.25 gives 173. For Goth red, where VeryLight is 0, it
-        ' gives 0 + 140 * 0.25 = 35, so "Dark" lands nearer VeryLight.
+        ' gives 140 + (0 - 140) * 0.25 = 105, so "Dark" stays nearer VeryDark.
         ColorDark = GetRangeColor(objChoice.rgbVeryDark, objChoice.rgbVeryLight, 0.25)
         NotifyPropertyChanged("ColorDark")
         ColorMid = GetRangeColor(objChoice.rgbVeryDark, objChoice.rgbVeryLight, 0.5)
@@ -239,9 +239,9 @@ Public Class clsTheme
 
         ' The result stays between the two channel values, so ToColor's byte conversion holds
         ' while inputs are 0 to 255.
-        nColor.Red = CInt((Math.Abs(VeryLight.Red - VeryDark.Red) * iMidRange) + (Math.Min(VeryLight.Red, VeryDark.Red)))
-        nColor.Green = CInt((Math.Abs(VeryLight.Green - VeryDark.Green) * iMidRange) + (Math.Min(VeryLight.Green, VeryDark.Green)))
-        nColor.Blue = CInt((Math.Abs(VeryLight.Blue - VeryDark.Blue) * iMidRange) + (Math.Min(VeryLight.Blue, VeryDark.Blue)))
+        nColor.Red = CInt(((VeryLight.Red - VeryDark.Red) * iMidRange) + VeryDark.Red)
+        nColor.Green = CInt(((VeryLight.Green - VeryDark.Green) * iMidRange) + VeryDark.Green)
+        nColor.Blue = CInt(((VeryLight.Blue - VeryDark.Blue) * iMidRange) + VeryDark.Blue)
 
         Return nColor.ToColor
     End Function
