@@ -109,8 +109,7 @@ Class MainWindow
     Private Function SaveDocument(ByVal objUDoc As UDContainer, ByVal bSaveAs As Boolean) As Boolean
         Dim szOldFilePath As String = objUDoc.FilePath
         If objUDocHandler.Save(objUDoc, bSaveAs) = False Then Return False
-        ' A new document whose Save As was cancelled still has no file.
-        If objUDoc.FilePath <> "" Then objRecentDocuments.DocumentSaved(objUDoc)
+        objRecentDocuments.DocumentSaved(objUDoc)
         ' After a Save As to another file, the old file is no longer open at the next start.
         If szOldFilePath <> "" And szOldFilePath <> objUDoc.FilePath Then
             For Each objRD As clsRecentDocuments.clsRecentDocument In objRecentDocuments.objList

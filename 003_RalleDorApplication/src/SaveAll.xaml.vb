@@ -40,8 +40,7 @@ Public Class SaveAll
             If ctlDoc.IsChecked = True Then
                 'Change the document depending on what is being saved
                 ctlDoc.IsSelected = True
-                ' A new document whose Save As was cancelled still has no file.
-                If objUDocHandler.Save(ctlDoc.objDoc, False) = True AndAlso ctlDoc.objDoc.FilePath <> "" Then
+                If objUDocHandler.Save(ctlDoc.objDoc, False) = True Then
                     'This variant of the function triggers the doc to be highlighted in the
                     'recents
                     objRecentDocuments.DocumentSaved(objSelectedUDoc)

@@ -78,8 +78,8 @@ Public Class UDHandler
             Return Me.Save(objUDoc)
 
         Else    ' User Cancelled, drop back to EH
-            ' A cancel reports True, the same result as a successful save.
-            Return True
+            ' A cancel reports False, since nothing was saved.
+            Return False
         End If
 
     End Function
