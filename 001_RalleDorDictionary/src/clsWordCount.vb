@@ -38,15 +38,11 @@ Public Class clsWordCount
     End Function
 
     Public Function GetWordCountNow(ByVal szText As String) As Integer
-        m_szText = szText
-        m_bAsync = False
-
-        Return WordCountThread()
+        Return GetWordsAsArray(szText).Count
     End Function
 
     ''' <summary>
-    ''' Reads m_szText and m_bAsync set by the caller. The event fires only for scheduled counts,
-    ''' never for GetWordCountNow.
+    ''' Reads m_szText and m_bAsync set by ScheduleWordCount, and raises the event for each count.
     ''' </summary>
     Public Function WordCountThread() As Integer
 

@@ -50,20 +50,21 @@ Public Class clsRTFFindReplaceStrings
     'Check a string for instances of a specified search term within the overall text, formatted or not
     Public Function DoesRTFStringContainText(ByVal szRTF As String, ByVal szFind As String, ByVal bMatchCase As Boolean) As Boolean
 
-        Dim objRTB As New System.Windows.Forms.RichTextBox
-        Dim iLocation As Integer
+        Using objRTB As New System.Windows.Forms.RichTextBox
+            Dim iLocation As Integer
 
-        objRTB.Rtf = szRTF
-        If bMatchCase = True Then
+            objRTB.Rtf = szRTF
+            If bMatchCase = True Then
 
-            iLocation = objRTB.Find(szFind, System.Windows.Forms.RichTextBoxFinds.MatchCase)
+                iLocation = objRTB.Find(szFind, System.Windows.Forms.RichTextBoxFinds.MatchCase)
 
-        Else
+            Else
 
-            iLocation = objRTB.Find(szFind)
+                iLocation = objRTB.Find(szFind)
 
-        End If
-        DoesRTFStringContainText = iLocation >= 0
+            End If
+            DoesRTFStringContainText = iLocation >= 0
+        End Using
 
     End Function
 
@@ -248,9 +249,7 @@ Public Class clsWordCounter
         'Return the word-count of the text IMMEDIATELY
         '(Synchronous)
 
-        m_szText = szText
-        m_bAsync = False
-        Return WordCountThread()
+        Return GetWordsAsArray(szText).Count
 
     End Function
 
@@ -265,7 +264,7 @@ Public Class clsWordCounter
 
         Dim szWords() As String
         Dim iCount As Integer
-        ' The text is copied to a local so that a later ScheduleWordCount or GetWordCountNow
+        ' The text is copied to a local so that a later ScheduleWordCount
         ' changing m_szText does not alter a count already under way.
         Dim szText As String = m_szText
         'Strip line-breaks and punctuation
@@ -289,7 +288,7 @@ Public Class clsWordCounter
             ' UI must marshal to it.
             RaiseEvent WordsCounted(iCount)
         End If
-        ' The synchronous call also clears this flag.
+        ' Cleared when the count finishes.
         InProgress = False
         Return iCount
 
