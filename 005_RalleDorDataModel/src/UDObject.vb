@@ -42,7 +42,7 @@ Public Class UDObject
         Get
             ' Names of up to 24 characters come back whole. Longer names keep their first 21
             ' characters plus "...", so a 30-character name shows as 24 characters.
-            If m_txtName.Length <= SHORTENED_NAME_LENGTH Then Return m_txtName
+            If m_txtName Is Nothing OrElse m_txtName.Length <= SHORTENED_NAME_LENGTH Then Return m_txtName
             Return m_txtName.Substring(0, SHORTENED_NAME_LENGTH - 3) & "..."
         End Get
     End Property
