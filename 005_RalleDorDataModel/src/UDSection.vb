@@ -275,7 +275,7 @@ Public Class UDSection
         TakeSnapshot()
         objFDProse = CloneFlowDocumentObject(objSS.objFDProse)
         objFDNotes = CloneFlowDocumentObject(objSS.objFDNotes)
-        objThought = New UDThought(objSS.txtName, objSS)
+        objThought = New UDThought(txtName, Me)
         objThought.CopyValuesFromAnother(objSS.objThought)
 
         m_objSnapshots.Remove(objSS)
@@ -528,6 +528,8 @@ Public Class UDSection
                 objSameLevel = objParent.GetNextInList(bBackward)
                 ' If there is no next item up, thats us at the top and we return nothing
                 If objSameLevel Is Nothing Then Return Nothing
+                objNext = objSameLevel.GetNextInSection(szText, bBackward, bCaseSensitive)
+                If objNext IsNot Nothing Then Return objNext
                 Return objSameLevel.GetNextWithTextPresent(szText, bBackward, bCaseSensitive)
             End If
 
@@ -700,12 +702,17 @@ Public Class UDSection
             m_objSections.Move(m_objSections.IndexOf(objSelected), m_objSections.IndexOf(objBefore))
         Else
             ' First, we remove it from its current parent. May need to make a backup first?
+            Dim objOldParent As UDSection = TryCast(objSelected.objParent, UDSection)
+            If objOldParent IsNot Nothing Then RemoveHandler objSelected.WordCountChanged, AddressOf objOldParent.SubSectionWordCountChanged
+            Dim objOldWriting As UDWriting = TryCast(objSelected.objParent, UDWriting)
+            If objOldWriting IsNot Nothing Then RemoveHandler objSelected.WordCountChanged, AddressOf objOldWriting.SubSectionWordCountChanged
             objSelected.objParent.objSections.Remove(objSelected)
             objSelected.objParent.NotifyPropertyChanged("objChildren")
             ' Next, we insert it in our collection
             m_objSections.Insert(m_objSections.IndexOf(objBefore), objSelected)
             ' Last, we set the objParent
             objSelected.objParent = Me
+            AddHandler objSelected.WordCountChanged, AddressOf SubSectionWordCountChanged
         End If
 
         NotifyPropertyChanged("objChildren")

@@ -89,7 +89,7 @@ Public Class UDWriting
     ''' iChange is a delta from one section. The total and today's history entry are updated
     ''' together.
     ''' </summary>
-    Private Sub SubSectionWordCountChanged(iChange As Integer)
+    Friend Sub SubSectionWordCountChanged(iChange As Integer)
         WordCount = WordCount + iChange
         objWordCountHistory.TouchWithCount(WordCount)
     End Sub
