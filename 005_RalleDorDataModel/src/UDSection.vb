@@ -30,7 +30,7 @@ Public Class UDSection
         m_objWordCounter.ScheduleWordCount(szText)
     End Sub
 
-    Private Sub SubSectionWordCountChanged(ByVal iChange As Integer)
+    Friend Sub SubSectionWordCountChanged(ByVal iChange As Integer)
         ' Used to pass on word counts
         RaiseEvent WordCountChanged(iChange)
     End Sub
@@ -699,7 +699,10 @@ Public Class UDSection
         If Not m_objSections.Contains(objBefore) Then Return False
 
         If m_objSections.Contains(objSelected) Then
-            m_objSections.Move(m_objSections.IndexOf(objSelected), m_objSections.IndexOf(objBefore))
+            Dim iFrom As Integer = m_objSections.IndexOf(objSelected)
+            Dim iTo As Integer = m_objSections.IndexOf(objBefore)
+            If iFrom < iTo Then iTo = iTo - 1
+            m_objSections.Move(iFrom, iTo)
         Else
             ' First, we remove it from its current parent. May need to make a backup first?
             Dim objOldParent As UDSection = TryCast(objSelected.objParent, UDSection)

@@ -287,14 +287,20 @@ Public Class UDWriting
 
         If m_objSections.Contains(objSelected) Then
             'Move its childs position in the parents collection
-            m_objSections.Move(m_objSections.IndexOf(objSelected), m_objSections.IndexOf(objBefore))
+            Dim iFrom As Integer = m_objSections.IndexOf(objSelected)
+            Dim iTo As Integer = m_objSections.IndexOf(objBefore)
+            If iFrom < iTo Then iTo = iTo - 1
+            m_objSections.Move(iFrom, iTo)
         Else
-            'Remove from other parent
+            'Remove from other parent, with its word-count hookup
+            Dim objOldParent As UDSection = TryCast(objSelected.objParent, UDSection)
+            If objOldParent IsNot Nothing Then RemoveHandler objSelected.WordCountChanged, AddressOf objOldParent.SubSectionWordCountChanged
             objSelected.objParent.objSections.Remove(objSelected)
             objSelected.objParent.NotifyPropertyChanged("objChildren")
             'Add to this collection to the positioned before
             m_objSections.Insert(m_objSections.IndexOf(objBefore), objSelected)
             objSelected.objParent = Me
+            AddHandler objSelected.WordCountChanged, AddressOf SubSectionWordCountChanged
         End If
 
         NotifyPropertyChanged("objChildren")
