@@ -40,16 +40,17 @@ Public Class clsDocConverterRTF
 
     Public Function ImportFromFile(szFilePath As String) As UDContainer
         Try
-            Dim objFileStream = New System.IO.FileStream(szFilePath, IO.FileMode.Open)
-            If objFileStream Is Nothing Then Return Nothing
-            Dim FDoc As New System.Windows.Documents.FlowDocument
-            Dim tr As New System.Windows.Documents.TextRange(FDoc.ContentStart, FDoc.ContentEnd)
-            tr.Load(objFileStream, System.Windows.DataFormats.Rtf)
-            Dim objUDoc As New UDContainer
-            Dim iFind = InStrRev(szFilePath, "\")
-            objUDoc.txtName = "Imported " & szFilePath.Substring(iFind)
-            objUDoc.objWriting.AddNewSection("Imported RTF", FDoc)
-            Return objUDoc
+            Using objFileStream = New System.IO.FileStream(szFilePath, IO.FileMode.Open)
+                If objFileStream Is Nothing Then Return Nothing
+                Dim FDoc As New System.Windows.Documents.FlowDocument
+                Dim tr As New System.Windows.Documents.TextRange(FDoc.ContentStart, FDoc.ContentEnd)
+                tr.Load(objFileStream, System.Windows.DataFormats.Rtf)
+                Dim objUDoc As New UDContainer
+                Dim iFind = InStrRev(szFilePath, "\")
+                objUDoc.txtName = "Imported " & szFilePath.Substring(iFind)
+                objUDoc.objWriting.AddNewSection("Imported RTF", FDoc)
+                Return objUDoc
+            End Using
         Catch pEx As Exception
 
         End Try
