@@ -61,8 +61,7 @@ Public Class clsDocumentArchive
         ' The archive file is read only on the first add. Later adds change the in-memory
         ' archive, and those changes reach disk only through SaveSerializedArchive.
         If m_objSerializedArchive Is Nothing AndAlso Not LoadSerializedArchive() Then Return False            ' load last
-        Call m_objSerializedArchive.AddDocumentImage(objUDoc)                       ' add this image to the documents stored
-        Return True
+        Return m_objSerializedArchive.AddDocumentImage(objUDoc)                     ' add this image to the documents stored
     End Function
 
     ''' <summary>
@@ -106,7 +105,10 @@ Public Class clsDocumentArchive
                     ' first.
                     m_objDocuments.Insert(0, objActiveDoc)                          ' add the new serialized document into the archive(s)
                 End If
-                objActiveDoc.AddImage(objUDoc)
+                If Not objActiveDoc.AddImage(objUDoc) Then
+                    If objActiveDoc.objImages.Count = 0 Then m_objDocuments.Remove(objActiveDoc)
+                    Return False
+                End If
                 Return True
             Catch pEx As Exception
             End Try
