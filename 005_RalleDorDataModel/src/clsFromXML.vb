@@ -49,7 +49,10 @@ Public Class clsFromXML
     Function LoadFromFile(szFilename As String) As Boolean
         Try
             Dim mXMLReader = New XmlTextReader(szFilename)
-            If Not LoadFromXMLReader(mXMLReader) Then Return False
+            If Not LoadFromXMLReader(mXMLReader) Then
+                mXMLReader.Close()
+                Return False
+            End If
             ' The path is stored only after a successful parse.
             m_szFilePath = szFilename
             Return True
@@ -99,7 +102,7 @@ Public Class clsFromXML
             Try
                 Dim objNode = m_objRootNode.SelectSingleNode("Name")
                 If objNode Is Nothing Then Return ""
-                Return CType(objNode.Value, String)
+                Return CType(objNode.InnerText, String)
             Catch pEx As Exception
             End Try
             Return ""
@@ -214,6 +217,7 @@ Friend Class clsToXML
         ' WriteEndDocument closes every element still open, including the Document root.
         m_objXMLWriter.WriteEndDocument()
         m_objXMLWriter.Flush()
+        m_objXMLWriter = Nothing
         ' Rewound so GetMemoryStream callers read from the start.
         m_objMemStream.Position = 0
     End Sub
@@ -222,10 +226,11 @@ Friend Class clsToXML
         Try
             Call CloseWriter()
             ' FileMode.Create overwrites an existing file.
-            Dim objFileStream = File.Open(szFilename, FileMode.Create)
-            m_objMemStream.WriteTo(objFileStream)
-            objFileStream.Flush()
-            objFileStream.Close()
+            Using objFileStream = File.Open(szFilename, FileMode.Create)
+                m_objMemStream.WriteTo(objFileStream)
+                objFileStream.Flush()
+                objFileStream.Close()
+            End Using
             Return True
         Catch pEx As Exception
         End Try

@@ -44,6 +44,7 @@ Public Class DataModelTests
             Dim objFX As New clsFromXML
             Assert.True(objFX.LoadFromFile(szFile))
             Assert.Equal("The Long Road", objFX.txtName)
+            Assert.Equal("The Long Road", objFX.DocumentName)
             Assert.Equal("Palatino Linotype", objFX.szDefaultFontFamily)
             Assert.Equal("13.5", objFX.szDefaultFontSize)
             Assert.Equal("42", objFX.oidVector)
