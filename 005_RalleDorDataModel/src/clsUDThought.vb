@@ -293,7 +293,10 @@ Public Class UDThoughts : Inherits UDObjectCollection
 
         End If
 
-        Me.objChildren.Move(Me.objChildren.IndexOf(objSelected), Me.objChildren.IndexOf(objBefore))
+        Dim iFrom As Integer = Me.objChildren.IndexOf(objSelected)
+        Dim iTo As Integer = Me.objChildren.IndexOf(objBefore)
+        If iFrom < iTo Then iTo -= 1
+        Me.objChildren.Move(iFrom, iTo)
 
         NotifyPropertyChanged("objChildren")
         objSelected.NotifyPropertyChanged("IsSelected")
