@@ -25,8 +25,10 @@ Public Class dlgObjectNameChange
 
 
     Private Sub Window_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
-        ' Opens where the pointer is, using coordinates relative to the main window.
-        Dim pos As Point = Mouse.GetPosition(Application.Current.MainWindow)
+        ' Opens where the pointer is, in screen coordinates.
+        Dim pos As Point = Application.Current.MainWindow.PointToScreen(Mouse.GetPosition(Application.Current.MainWindow))
+        Dim src As PresentationSource = PresentationSource.FromVisual(Me)
+        If src IsNot Nothing Then pos = src.CompositionTarget.TransformFromDevice.Transform(pos)
         Left = pos.X
         Top = pos.Y
 
