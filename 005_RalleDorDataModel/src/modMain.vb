@@ -322,8 +322,9 @@ Module modMain
         ' stream.
         Dim resourceName As String = String.Format("{0}.{1}", curAssembly.GetName.Name, szResource)
         Dim resourceNames As String() = curAssembly.GetManifestResourceNames()
-        Dim reader = New StreamReader(curAssembly.GetManifestResourceStream(resourceName))
-        Return reader.ReadToEnd
+        Using reader = New StreamReader(curAssembly.GetManifestResourceStream(resourceName))
+            Return reader.ReadToEnd
+        End Using
     End Function
 
     ''' <summary>
