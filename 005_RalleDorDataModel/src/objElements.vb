@@ -148,6 +148,7 @@ Public Class dlgNewElement
     ''' Wraps around: with three suggestions, Next from index 2 goes to 0.
     ''' </summary>
     Private Sub btAttribNext_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btAttribNext.Click
+        If m_objSuggestionElements.Count = 0 Then Exit Sub
         idxAttrib += 1
         If idxAttrib = m_objSuggestionElements.Count Then
             idxAttrib = 0
@@ -161,6 +162,7 @@ Public Class dlgNewElement
     ''' Back from index 0 goes to the last suggestion.
     ''' </summary>
     Private Sub btAttribBack_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btAttribBack.Click
+        If m_objSuggestionElements.Count = 0 Then Exit Sub
         idxAttrib -= 1
         If idxAttrib < 0 Then
             idxAttrib = m_objSuggestionElements.Count - 1
@@ -180,6 +182,7 @@ Public Class dlgNewElement
     ''' another attribute and back.
     ''' </summary>
     Private Sub txtAttribDesc_KeyUp(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles txtAttribDesc.KeyUp
+        If objCurrentAttrib Is Nothing Then Exit Sub
         objCurrentAttrib.txtValue = txtAttribDesc.Text
     End Sub
 
