@@ -142,8 +142,8 @@ Friend Class clsEditorHelpers
     End Function
 
     ''' <summary>
-    ''' Counts insertion positions back to the line start. Two positions past the start gives 2,
-    ''' while at the start or one past it gives 1.
+    ''' Counts insertion positions back to the line start. Two positions past the start gives 3,
+    ''' one past it gives 2, and at the start gives 1.
     ''' </summary>
     Friend Shared Function GetColumnNumberFromSelection(position As TextPointer) As Integer
         If position Is Nothing Then Return 0
@@ -154,7 +154,7 @@ Friend Class clsEditorHelpers
             pos = pos + 1
             'scroll up in paragraph as well starts from 0
             position = position.GetNextInsertionPosition(LogicalDirection.Backward)
-        Loop While position IsNot Nothing AndAlso position.CompareTo(start) > 0
+        Loop While position IsNot Nothing AndAlso position.CompareTo(start) >= 0
 
         Return pos
     End Function
