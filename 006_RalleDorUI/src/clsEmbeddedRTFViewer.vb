@@ -57,9 +57,9 @@ Public Class clsEmbeddedRTFViewer
 
         ' A missing resource yields Nothing here and the StreamReader constructor throws, which
         ' SetContent catches.
-        Dim sr As New StreamReader(executingAssembly.GetManifestResourceStream(res))
-
-        Return sr.ReadToEnd()
+        Using sr As New StreamReader(executingAssembly.GetManifestResourceStream(res))
+            Return sr.ReadToEnd()
+        End Using
     End Function
 
     'Event that occurs when a Hyperlink object is clicked
