@@ -183,9 +183,8 @@ Public Class clsRTFFindReplaceStrings
 
         If bMatchCase = False Then
 
-            ' One-character replacements are left as given. Example: matching "Cat" when replacing
-            ' with "dog" gives "Dog".
-            If szReplace.Length > 1 Then
+            ' Example: matching "Cat" when replacing with "dog" gives "Dog".
+            If szReplace.Length > 0 Then
 
                 szTest = objTR.Text.Substring(0, 1)
 

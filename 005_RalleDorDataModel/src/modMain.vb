@@ -252,12 +252,12 @@ Module modMain
     ''' <param name="bMatchCase"></param>
     ''' <remarks></remarks>
     Private Sub ReplaceTextRangeText(ByRef objTR As TextRange, szReplace As String, bMatchCase As Boolean)
-        ' Case copying applies only to case-insensitive searches with a replacement longer
-        ' than one character. If the matched text starts in uppercase, the first letter of the
+        ' Case copying applies only to case-insensitive searches with a non-empty
+        ' replacement. If the matched text starts in uppercase, the first letter of the
         ' replacement is capitalized and the rest is kept as typed. For example, replacing
         ' "dog" with "cat" over "Dog" gives "Cat". A non-letter first character equals its
         ' UCase, so it also capitalizes.
-        If Not bMatchCase AndAlso szReplace.Length > 1 Then
+        If Not bMatchCase AndAlso szReplace.Length > 0 Then
             Dim szFirstChar = objTR.Text.Substring(0, 1)
             If szFirstChar = UCase(szFirstChar) Then szReplace = UCase(szReplace.Substring(0, 1)) & szReplace.Substring(1)
         End If

@@ -14,16 +14,17 @@ Public Class clsRTFFindReplaceStrings
 
     Public Function DoesRTFStringContainText(ByVal szRTF As String, ByVal szFind As String, ByVal bMatchCase As Boolean) As Boolean
 
-        Dim objTRTB As New System.Windows.Forms.RichTextBox
-        objTRTB.Rtf = szRTF
+        Using objTRTB As New System.Windows.Forms.RichTextBox
+            objTRTB.Rtf = szRTF
 
-        If bMatchCase Then
-            Return objTRTB.Find(szFind, System.Windows.Forms.RichTextBoxFinds.MatchCase) >= 0
-        ElseIf Not bMatchCase Then
-            Return objTRTB.Find(szFind) >= 0
-        End If
+            If bMatchCase Then
+                Return objTRTB.Find(szFind, System.Windows.Forms.RichTextBoxFinds.MatchCase) >= 0
+            ElseIf Not bMatchCase Then
+                Return objTRTB.Find(szFind) >= 0
+            End If
 
-        Return False
+            Return False
+        End Using
 
     End Function
 
@@ -127,7 +128,7 @@ Public Class clsRTFFindReplaceStrings
         'Level of upcasing no included in RTB find, so this must be done manuall in the find/replace process.
         If Not bMatchCase Then
             'Find upper-lower casing.
-            If szReplace.Length > 1 Then
+            If szReplace.Length > 0 Then
                 Dim szTest As String = objTR.Text.Substring(0, 1)
                 ' A found text starting with a capital, or with a non-letter that UCase leaves
                 ' unchanged, capitalises the replacement: "Cat" with "dog" gives "Dog".

@@ -142,9 +142,8 @@ Partial Public Class ctlNotedRichTextBox
         '-----
         If bMatchCase = False Then
             ' A lowercase replacement is capitalised only when the replaced text starts with an
-            ' uppercase letter. For example, "Cat" replaced with "dog" gives "Dog". A
-            ' one-character replacement is never changed.
-            If szReplace.Length > 1 Then
+            ' uppercase letter. For example, "Cat" replaced with "dog" gives "Dog".
+            If szReplace.Length > 0 Then
                 szFChar = NativeRTB.Selection.Text.Substring(0, 1)
                 If szFChar = UCase(szFChar) Then szReplace = UCase(szReplace.Substring(0, 1)) & szReplace.Substring(1)
             End If
@@ -257,7 +256,7 @@ Partial Public Class ctlNotedRichTextBox
         If bMatchCase = False Then
             ' Same first-letter case rule as ReplaceSelectedText, applied to a range found by
             ' replace all.
-            If szReplace.Length > 1 Then
+            If szReplace.Length > 0 Then
                 szFChar = objTR.Text.Substring(0, 1)
                 If szFChar = UCase(szFChar) Then szReplace = UCase(szReplace.Substring(0, 1)) & szReplace.Substring(1)
             End If

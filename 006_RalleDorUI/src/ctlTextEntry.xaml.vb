@@ -146,7 +146,7 @@ Public Class ctlTextEntry
                                     bMatchCase As Boolean)
         ' Same capital-first-letter rule as ReplaceTextRangeText, applied to the current
         ' selection.
-        If bMatchCase = False AndAlso szReplace.Length > 1 Then
+        If bMatchCase = False AndAlso szReplace.Length > 0 Then
             Dim szFirstLetter As String = rtb.Selection.Text.Substring(0, 1)
             If szFirstLetter = UCase(szFirstLetter) Then
                 szReplace = UCase(szReplace.Substring(0, 1)) & szReplace.Substring(1)
@@ -271,7 +271,7 @@ Public Class ctlTextEntry
         ' With case-insensitive matching, a capital first letter on the match carries over to the
         ' replacement. "Cat" replaced with "dog" gives "Dog". A first character that has no case,
         ' such as a digit, also passes this test.
-        If bMatchCase = False AndAlso szReplace.Length > 1 Then
+        If bMatchCase = False AndAlso szReplace.Length > 0 Then
             Dim szFirstLetter As String = objTR.Text.Substring(0, 1)
             If szFirstLetter = UCase(szFirstLetter) Then
                 szReplace = UCase(szReplace.Substring(0, 1)) & szReplace.Substring(1)
