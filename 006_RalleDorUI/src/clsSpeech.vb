@@ -160,6 +160,15 @@ Public Class clsSpeech
         Public Function Speak(ByVal szText As String, Optional ByVal bWaitToFinish As Boolean = False) As Boolean
             Try
 
+                ' An earlier speech thread is cancelled and allowed to end before the shared text
+                ' and flag are reused.
+                If (m_threadSpeak IsNot Nothing) Then
+                    Do While m_threadSpeak.IsAlive
+                        m_objSpeech.SpeakAsyncCancelAll()
+                        m_threadSpeak.Join(100)
+                    Loop
+                End If
+
                 m_szCurrentSpeech = szText
 
                 m_threadSpeak = New System.Threading.Thread(AddressOf _SpeakThread)
@@ -168,6 +177,7 @@ Public Class clsSpeech
                 m_isSpeaking = True
 
                 m_threadSpeak.Start()
+                If bWaitToFinish Then m_threadSpeak.Join()
                 Return True
 
             Catch ex As Exception
@@ -218,6 +228,7 @@ Public Class clsSpeech
                     ProductMessageBox("The speech engine failed to start with no valid voices installed. Please check your text to speech settings in your control panel, ease of access settings.", MsgBoxStyle.OkOnly, "RalleDor")
                     ' Finished is raised so that listeners do not wait for speech that never
                     ' starts.
+                    m_isSpeaking = False
                     RaiseEvent Finished()
                     Exit Sub
                 End If
@@ -235,12 +246,13 @@ Public Class clsSpeech
                 RaiseEvent Finished()
 
             Catch ex As Exception
-                ' A cancelled speech arrives here with this message and is not reported to the
-                ' user as a failure.
-                If (ex.Message <> "Async operation canceled.") Then
+                ' A cancelled speech arrives here as an OperationCanceledException and is not
+                ' reported to the user as a failure. Halt raises Finished itself.
+                If (Not TypeOf ex Is OperationCanceledException) Then
                     ProductMessageBox("The speech engine failed to start. Please check your text to speech settings in your control panel, ease of access settings.", MsgBoxStyle.OkOnly, "RalleDor")
+                    m_isSpeaking = False
+                    RaiseEvent Finished()
                 End If
-                RaiseEvent Finished()
             End Try
         End Sub
     End Class
