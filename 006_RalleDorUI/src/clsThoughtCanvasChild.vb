@@ -1,5 +1,6 @@
 Imports RalleDor.DataModel
 Imports System.Xml
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -89,14 +90,28 @@ Public Class clsThoughtCanvasChild
 
     End Sub
 
+    Private m_objKeyWindow As Window
+
     Private Sub clsThoughtCanvasChild_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' GetWindow returns Nothing while the control is outside a window, and the exception is
         ' swallowed; such a child never gets the Delete key.
         Try
-            AddHandler Window.GetWindow(Me).KeyDown, New System.Windows.Input.KeyEventHandler(AddressOf TestKey)
+            If m_objKeyWindow IsNot Nothing Then
+                RemoveHandler m_objKeyWindow.KeyDown, AddressOf TestKey
+                m_objKeyWindow = Nothing
+            End If
+            m_objKeyWindow = Window.GetWindow(Me)
+            AddHandler m_objKeyWindow.KeyDown, New System.Windows.Input.KeyEventHandler(AddressOf TestKey)
         Catch ex As Exception
 
         End Try
+    End Sub
+
+    Private Sub clsThoughtCanvasChild_Unloaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Unloaded
+        If m_objKeyWindow IsNot Nothing Then
+            RemoveHandler m_objKeyWindow.KeyDown, AddressOf TestKey
+            m_objKeyWindow = Nothing
+        End If
     End Sub
 
 #Region "Selection (Handlers)"
@@ -367,7 +382,7 @@ Public Class clsThoughtCanvasChild
         Else
             ' Format is left,top,width,height, for example "120,40,200,150". The larger of the set
             ' and rendered size is kept.
-            Dim strVectors As String = Canvas.GetLeft(Me) & "," & Canvas.GetTop(Me) & "," & Math.Max(Me.Width, Me.ActualWidth) & "," & Math.Max(Me.Height, Me.ActualHeight)
+            Dim strVectors As String = Canvas.GetLeft(Me).ToString(CultureInfo.InvariantCulture) & "," & Canvas.GetTop(Me).ToString(CultureInfo.InvariantCulture) & "," & Math.Max(Me.Width, Me.ActualWidth).ToString(CultureInfo.InvariantCulture) & "," & Math.Max(Me.Height, Me.ActualHeight).ToString(CultureInfo.InvariantCulture)
             objXMLWriter.WriteAttributeString("Vectors", strVectors)
         End If
     End Sub
@@ -378,13 +393,13 @@ Public Class clsThoughtCanvasChild
         ' attribute throws to the caller.
         Dim strVectors As String = objXMLNode.Attributes.GetNamedItem("Vectors").Value
         Dim strVector As String() = strVectors.Split(",")
-        ' Strings convert to Double implicitly. A short or non-numeric list throws here and is
-        ' ignored, keeping whatever was already applied.
+        ' Strings are parsed to Double with the invariant culture. A short or non-numeric list
+        ' throws here and is ignored, keeping whatever was already applied.
         Try
-            Canvas.SetLeft(Me, strVector(0))
-            Canvas.SetTop(Me, strVector(1))
-            Me.Width = strVector(2)
-            Me.Height = strVector(3)
+            Canvas.SetLeft(Me, Double.Parse(strVector(0), CultureInfo.InvariantCulture))
+            Canvas.SetTop(Me, Double.Parse(strVector(1), CultureInfo.InvariantCulture))
+            Me.Width = Double.Parse(strVector(2), CultureInfo.InvariantCulture)
+            Me.Height = Double.Parse(strVector(3), CultureInfo.InvariantCulture)
         Catch ex As Exception
 
         End Try
