@@ -128,6 +128,13 @@ Public Class clsThoughtViewCanvas
         Return gbgnd
     End Function
 
+    Protected Overrides Sub OnRenderSizeChanged(sizeInfo As SizeChangedInfo)
+        MyBase.OnRenderSizeChanged(sizeInfo)
+        If m_BackgroundStyle = eBackgroundStyle.Graph AndAlso m_gridTile IsNot Nothing Then
+            Me.Background = CanvasGridBrush()
+        End If
+    End Sub
+
     Public Event ThoughtRedirectRequest(objThought As UDThought)
     Public Sub RequestThoughtRedirect(objThought As UDThought)
         RaiseEvent ThoughtRedirectRequest(objThought)
