@@ -90,7 +90,7 @@ Public Class clsTips
             Case eTip.ThoughtLabel
                 szTitle = "Using a Label"
                 szBody = "You are about to use a Label."
-                szBody = szBody & vbCrLf & vbCrLf & "Stickies are the simplest things for thoughts and notes. The idea is that you use them to provide a title to a group of items. This really helps when you have added quite a few items to your canvas and want to group them."
+                szBody = szBody & vbCrLf & vbCrLf & "Labels are the simplest things for thoughts and notes. The idea is that you use them to provide a title to a group of items. This really helps when you have added quite a few items to your canvas and want to group them."
             Case eTip.ThoughtSticky
                 szTitle = "Using a Sticky Note"
                 szBody = "You are about to use a Sticky Note."
