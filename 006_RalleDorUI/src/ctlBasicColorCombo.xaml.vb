@@ -19,10 +19,11 @@ Partial Public Class ctlBasicColorCombo
                 ' first check ignores.
                 cb.SelectedIndex = -1
                 cb.Background = Windows.Media.Brushes.LightGray
+                m_Brush = value
 
                 ' Setting SelectedIndex raises SelectionChanged right away, so m_bUserMode is
                 ' cleared around it to keep ColorSelected from firing for a value set in code.
-                For I = 0 To cb.Items.Count
+                For I = 0 To cb.Items.Count - 1
                     Dim c As clsBrushInfo = cb.Items(I).Content
                     ' A match is by object identity, so only a brush taken from one of these
                     ' items, such as the one passed by ColorSelected, selects an entry; an equal
