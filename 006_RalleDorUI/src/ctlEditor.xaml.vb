@@ -499,7 +499,7 @@ Partial Public Class ctlEditor : Inherits UserControl
 
         ' Get bitmap image
         Try
-            ' Any failure to load or decode the file is swallowed by the Catch below, and nothing
+            ' Any failure to load or decode the file is reported by the Catch below, and nothing
             ' is inserted.
             Dim bimImage As New BitmapImage(New Uri(szPath, UriKind.Absolute))
 
@@ -512,6 +512,7 @@ Partial Public Class ctlEditor : Inherits UserControl
             ' Insert image
             Dim objUIC As New InlineUIContainer(newImage, objInsertPosition)
         Catch ex As Exception
+            ProductMessageBox("The image could not be inserted. " & ex.Message, MsgBoxStyle.OkOnly, "RalleDor")
 
         End Try
     End Sub
