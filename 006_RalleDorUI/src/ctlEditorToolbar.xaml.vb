@@ -5,7 +5,8 @@ Partial Public Class ctlEditorToolbar
     Private Sub ctlEditorToolbar_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' The sort goes on the items view over the bound system font list, so the names show in
         ' order without changing the source collection.
-        cbFontFamily.Items.SortDescriptions.Add(New System.ComponentModel.SortDescription("Content", ListSortDirection.Ascending))
+        cbFontFamily.Items.SortDescriptions.Clear()
+        cbFontFamily.Items.SortDescriptions.Add(New System.ComponentModel.SortDescription("Source", ListSortDirection.Ascending))
     End Sub
 
     Dim m_bNotesMode As Boolean = False
@@ -124,7 +125,7 @@ Partial Public Class ctlEditorToolbar
         ' toolbar.
         BusyIndicator.SetBusy(True)
         Try
-            If cbFontFamily.SelectedItem Is Nothing Then Exit Sub
+            If cbFontFamily.SelectedItem Is Nothing Then Exit Try
             ' The list is bound to the system font families, so each item is a FontFamily and the
             ' cast matches.
             RaiseEvent Request_FontFamily_Change(CType(cbFontFamily.SelectedItem, System.Windows.Media.FontFamily))
