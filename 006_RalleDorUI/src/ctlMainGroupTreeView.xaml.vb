@@ -321,6 +321,7 @@ Partial Public Class ctlMainGroupTreeView
             ' the Drop handlers run during it and check the flag.
             m_DragDropInProgress = True
             DragDrop.DoDragDrop(m_objSelectedVisual, objData, DragDropEffects.Move)
+            m_DragDropInProgress = False
 
         Catch ex As Exception
 
@@ -329,7 +330,7 @@ Partial Public Class ctlMainGroupTreeView
     End Sub
 
     ''' <summary>
-    ''' Cleared by the Drop handlers and by MouseLeftButtonUp on this control.
+    ''' Cleared by the Drop handlers, by MouseLeftButtonUp on this control and when DoDragDrop returns.
     ''' </summary>
     Private m_DragDropInProgress As Boolean = False
 
@@ -392,6 +393,7 @@ Partial Public Class ctlMainGroupTreeView
             objData = New DataObject("TreeSection", m_objSelected)
             m_DragDropInProgress = True
             DragDrop.DoDragDrop(m_objSelectedVisual, objData, DragDropEffects.Move)
+            m_DragDropInProgress = False
 
         Catch ex As Exception
 
@@ -480,6 +482,7 @@ Partial Public Class ctlMainGroupTreeView
             objData = New DataObject("TreeThought", m_objSelected)
             m_DragDropInProgress = True
             DragDrop.DoDragDrop(m_objSelectedVisual, objData, DragDropEffects.Move)
+            m_DragDropInProgress = False
 
         Catch ex As Exception
 
@@ -655,6 +658,7 @@ Partial Public Class ctlMainGroupTreeView
             objData = New DataObject("TreeElement", m_objSelected)
             m_DragDropInProgress = True
             ev = DragDrop.DoDragDrop(m_objSelectedVisual, objData, DragDropEffects.Move)
+            m_DragDropInProgress = False
             ev = DragDropEffects.None
 
 
@@ -692,7 +696,7 @@ Partial Public Class ctlMainGroupTreeView
         objSender = TryCast(sender.DataContext, UDObject)
         ' Elements reorder only among their exact runtime type, such as characters among
         ' characters.
-        If objSender.GetType Is m_objSelected.GetType Then
+        If objSender IsNot Nothing AndAlso m_objSelected IsNot Nothing AndAlso objSender.GetType Is m_objSelected.GetType Then
             e.Effects = DragDropEffects.Move
         Else
             e.Effects = DragDropEffects.None
