@@ -111,9 +111,11 @@ Public Class ctlNewNovelWizard
 
         Next
 
-        ' Subtracts every removed character from the caret position. Example: "5a000" with the
+        ' Subtracts each removed character before the caret from the caret position. Example: "5a000" with the
         ' caret after "a" (2) becomes "5000" with the caret at 1.
-        iNewPoint -= (txtWords.Text.Length - szNew.Length)
+        For Each [cChar] As Char In txtWords.Text.Substring(0, txtWords.SelectionStart)
+            If Not Char.IsDigit([cChar]) Then iNewPoint -= 1
+        Next
 
         txtWords.Text = szNew
 
@@ -200,7 +202,8 @@ Public Class ctlNewNovelWizard
 
                 If ckIsTarget.IsChecked Then
 
-                    objUDoc.objProductivity.iTargetWordCount = CInt(txtWords.Text)
+                    Dim iWords As Integer
+                    If Integer.TryParse(txtWords.Text, iWords) Then objUDoc.objProductivity.iTargetWordCount = iWords
                     objUDoc.objProductivity.dtTarget = CDate(dtTarget.SelectedDate)
 
                 End If
