@@ -12,7 +12,7 @@ Partial Public Class ctlPublishCompile
 
     Private m_objUDoc As UDContainer
     ''' <summary>
-    ''' Assigning a container shows the start grid and collapses the XPS and text previews, so a
+    ''' Assigning a container shows the start grid and collapses the XPS, text and web previews, so a
     ''' preview must be compiled again for the new document.
     ''' </summary>
     Public Property objUDC() As UDContainer
@@ -21,6 +21,7 @@ Partial Public Class ctlPublishCompile
             modMain.SetVisibility(grdStart, True, False)
             modMain.SetVisibility(objDV, False, True)
             modMain.SetVisibility(objTBSV, False, True)
+            modMain.SetVisibility(objWB, False, True)
         End Set
         Get
             Return m_objUDoc
@@ -80,6 +81,9 @@ Partial Public Class ctlPublishCompile
                     Return eCompileResult.Failed
                 End If
             Catch ex As Exception
+                BusyIndicator.ShowBusyIndicator(False, "", Nothing)
+                Me.ShowControl(grdStart)
+                ProductMessageBox("The document could not be compiled. " & ex.Message, MsgBoxStyle.OkOnly, "RalleDor")
                 Return eCompileResult.Failed
             End Try
         ElseIf m_FormatType = eFormatType.TEXT Then
