@@ -11,6 +11,7 @@ Partial Public Class ctlPublishIncludeTreeView
             m_objUDC = value
             ' ItemsSource cannot be set while Items holds directly added entries, so they are
             ' cleared first. Assigning Nothing fails on the next line.
+            tvIncludes.ItemsSource = Nothing
             tvIncludes.Items.Clear()
             tvIncludes.ItemsSource = m_objUDC.objWriting.objChildren
         End Set
