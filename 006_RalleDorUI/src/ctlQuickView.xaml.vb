@@ -33,6 +33,7 @@ Partial Public Class ctlQuickView
         Set(value As System.Collections.ObjectModel.ObservableCollection(Of UDContainer))
             m_objUDocs = value
             For Each objDoc As UDContainer In m_objUDocs
+                RemoveHandler objDoc.ThoughtInQuickViewRequest, AddressOf SideNoteThoughtRequest
                 AddHandler objDoc.ThoughtInQuickViewRequest, AddressOf SideNoteThoughtRequest
             Next
         End Set
@@ -63,6 +64,7 @@ Partial Public Class ctlQuickView
         PopulateHistoryList()
         cbDocuments.Items.Clear()
         For Each objDoc As UDContainer In m_objUDocs
+            RemoveHandler objDoc.ThoughtInQuickViewRequest, AddressOf SideNoteThoughtRequest
             AddHandler objDoc.ThoughtInQuickViewRequest, AddressOf SideNoteThoughtRequest
             cbDocuments.Items.Add(objDoc)
         Next
@@ -326,6 +328,9 @@ Partial Public Class ctlQuickView
             'Items are populated automatically
         End If
 
+        If Not cbItems.Items.Contains(objItem) Then
+            cbItemTypes.SelectedIndex = 0
+        End If
         'Now select the item on the main panel
         cbItems.SelectedItem = objItem
 
@@ -363,6 +368,10 @@ Partial Public Class ctlQuickView
             objQuickView = cbItems.SelectedItem
         Else
             objQuickView = objNotAvailable
+        End If
+        If objQuickView Is Nothing Then
+            BusyIndicator.ShowBusyIndicator(False)
+            Exit Sub
         End If
 
 
