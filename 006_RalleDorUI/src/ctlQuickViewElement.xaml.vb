@@ -46,7 +46,10 @@ Public Class ctlQuickViewElement
 
     Private Sub cbAttrib_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles cbAttrib.SelectionChanged
         ' Guards the case where the list empties or the selection is cleared.
-        If cbAttrib.SelectedItem Is Nothing Then Exit Sub
+        If cbAttrib.SelectedItem Is Nothing Then
+            tbAttribValue.Text = ""
+            Exit Sub
+        End If
         tbAttribValue.Text = cbAttrib.SelectedItem.txtValue
     End Sub
 
