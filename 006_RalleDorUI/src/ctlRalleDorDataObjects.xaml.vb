@@ -55,6 +55,7 @@ Public Class ctlRalleDorDataObjects
 
         If obj Is Nothing Then
 
+            m_objSelectedControl = Nothing
             Exit Sub
 
         End If
