@@ -5,6 +5,7 @@ Imports System.Windows.Media.Effects
 
 Partial Public Class ctlSectionListItem
     Private m_objSection As UDSection
+    Private m_bLoading As Boolean
     Sub New(ByVal objSection As UDSection)
 
         ' This call is required by the designer.
@@ -34,8 +35,10 @@ Partial Public Class ctlSectionListItem
 
         Else
             ' On first load this changes the index from -1, so SelectionChanged runs. BindToStatus
-            ' then re-stamps dtCompleted or dtDraft with the current time.
+            ' then shows the stored dates without re-stamping them.
+            m_bLoading = True
             cbStatus.SelectedIndex = m_objSection.Status
+            m_bLoading = False
 
         End If
 
@@ -90,18 +93,18 @@ Partial Public Class ctlSectionListItem
 
         ' Every listed status overwrites this text. It only remains for a status outside the three
         ' cases.
-        txtCompleted.Text = "Completed: " & m_objSection.dtDraft.ToString("dd-MMMM-yy")
+        txtCompleted.Text = "Completed: " & m_objSection.dtCompleted.ToString("dd-MMMM-yy")
 
         Select Case m_objSection.Status
             Case UDObject.eStatus.Draft
                 txtDraft.Text = "Draft: " & m_objSection.dtDraft.ToString("dd-MMMM-yy")
-                m_objSection.dtCompleted = Now
+                If Not m_bLoading Then m_objSection.dtCompleted = Now
                 txtCompleted.Text = "Completed: " & m_objSection.dtCompleted.ToString("dd-MMMM-yy")
                 SetStatusAppearance(Colors.GreenYellow, 1.0, 5, 10, 1.0)
 
             Case UDObject.eStatus.InProgess
                 'clear completed date
-                m_objSection.dtDraft = Now
+                If Not m_bLoading Then m_objSection.dtDraft = Now
                 txtDraft.Text = "Draft: " & m_objSection.dtDraft.ToString("dd-MMMM-yy")
                 txtCompleted.Text = ""
                 SetStatusAppearance(Colors.Yellow, 1.0, 5, 10, 1.0)
