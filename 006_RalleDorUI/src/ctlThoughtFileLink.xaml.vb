@@ -131,6 +131,8 @@ Partial Public Class ctlThoughtFileLink
             If Me.objPath = "" Then
                 c.DeleteChild(Me)
             Else
+                Me.imgIconPreview.Visibility = Windows.Visibility.Hidden
+                Me.txtPathEdit.Visibility = Windows.Visibility.Visible
                 ResetPropertiesSize()
                 Me.objIcon.Visibility = Windows.Visibility.Visible
                 Me.objProperties.Visibility = Windows.Visibility.Hidden
@@ -160,7 +162,7 @@ Partial Public Class ctlThoughtFileLink
         Me.objPath = Me.txtPathEdit.Text
         ' The previewed icon replaces the shown icon only on OK, so Cancel keeps the previous
         ' icon.
-        imgIcon.Source = imgIconPreview.Source
+        If Me.imgIconPreview.Visibility = Windows.Visibility.Visible Then imgIcon.Source = imgIconPreview.Source
         Me.imgIconPreview.Visibility = Windows.Visibility.Hidden
         Me.txtPathEdit.Visibility = Windows.Visibility.Visible
 

@@ -128,6 +128,8 @@ Public Class ctlThoughtImage : Inherits clsThoughtCanvasChild
             objGenericCanvas.DeleteChild(Me)
             Exit Sub
         End If
+        imgIconPreview.Visibility = Windows.Visibility.Collapsed
+        txtPathEdit.Visibility = Windows.Visibility.Visible
         ResetPropertiesSize()
         objIcon.Visibility = Windows.Visibility.Visible
         objProperties.Visibility = Windows.Visibility.Collapsed
@@ -155,7 +157,7 @@ Public Class ctlThoughtImage : Inherits clsThoughtCanvasChild
         objPath = txtPathEdit.Text
         ' The browsed image goes into the preview only, and becomes the icon here on OK, so Cancel
         ' keeps the old icon.
-        imgIcon.Source = imgIconPreview.Source
+        If imgIconPreview.Visibility = Windows.Visibility.Visible Then imgIcon.Source = imgIconPreview.Source
         imgIconPreview.Visibility = Windows.Visibility.Collapsed
         txtPathEdit.Visibility = Windows.Visibility.Visible
 
