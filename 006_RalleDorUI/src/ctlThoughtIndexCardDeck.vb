@@ -92,6 +92,8 @@ Public Class ctlThoughtIndexCardDeck
     End Function
 
     Private Sub DisconnectChild(objChild As clsThoughtCanvasChild)
+        RemoveHandler objChild.UndockMe, AddressOf DisconnectChild
+
         ' Removing can leave the index past the end. ShowCard wraps it back to 0.
         objChildren.Remove(objChild)
         ShowCard()
