@@ -191,8 +191,10 @@ Public Partial Class ctlThoughtLink
             Me.objComment = Me.txtCommentEdit.Text
         End If
 
-        Me.m_objThought = CType(Me.cbThoughts.SelectedItem, DataModel.UDThought)
-        Me.oidThought = Me.m_objThought.oid
+        If Me.cbThoughts.SelectedItem IsNot Nothing Then
+            Me.m_objThought = CType(Me.cbThoughts.SelectedItem, DataModel.UDThought)
+            Me.oidThought = Me.m_objThought.oid
+        End If
 
         ResetPropertiesSize()
         Me.objIcon.Visibility = Windows.Visibility.Visible
