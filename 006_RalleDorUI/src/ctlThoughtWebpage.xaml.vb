@@ -126,6 +126,7 @@ Partial Public Class ctlThoughtWebpage
     Private Sub txtPathEdit_LostFocus(ByVal sender As Object,
                             ByVal e As System.Windows.RoutedEventArgs) Handles txtPathEdit.LostFocus
         If BrowserIsValidURL(txtPathEdit.Text) Then Exit Sub
+        If txtPathEdit.Text = "" Or txtPathEdit.Text = NO_PATH Then Exit Sub
         txtPathEdit.Text = "http://" & txtPathEdit.Text
     End Sub
     Private Sub txtPath_SelectionChanged(sender As Object, e As System.Windows.RoutedEventArgs) Handles txtPathEdit.SelectionChanged
