@@ -87,8 +87,8 @@ Partial Public Class ctlTreeViewEditLabel
     End Sub
 
     ''' <summary>
-    ''' Scales the entry box by the tree's horizontal factor M11 on both axes; e.g. M11 = 1.5 gives
-    ''' ScaleTransform(1.5, 1.5). The tree's vertical scale and offsets are not used. Without a
+    ''' Scales the entry box by the inverse of the tree's horizontal factor M11 on both axes; e.g.
+    ''' M11 = 1.5 gives ScaleTransform(1/1.5, 1/1.5). The tree's vertical scale and offsets are not used. Without a
     ''' TreeView ancestor the box keeps its transform.
     ''' </summary>
     Private Shared Sub ReverseScaleEntryBox(ByVal obj As ctlTreeViewEditLabel)
@@ -101,8 +101,8 @@ Partial Public Class ctlTreeViewEditLabel
         trans = tv.RenderTransform
 
         obj.txtEntry.RenderTransform = New System.Windows.Media.ScaleTransform( _
-                                                                                  trans.Value.M11, _
-                                                                                  trans.Value.M11 _
+                                                                                  1 / trans.Value.M11, _
+                                                                                  1 / trans.Value.M11 _
                                       )
         Beep()
 
