@@ -58,6 +58,7 @@ Partial Public Class ctlUDProductivity
         If m_objItem.dtTarget <> CDate("#2000-01-01#") Then  ' 1st Jan 2000 is flagged as "not set"
             dtTarget.SelectedDate = m_objItem.dtTarget
             CalculateTarget()
+            DrawGraph()
         Else
             dtTarget.SelectedDate = Nothing
             DrawGraph()
@@ -126,9 +127,10 @@ Partial Public Class ctlUDProductivity
     Private Sub txtTargetCount_LostFocus(sender As Object, e As System.Windows.RoutedEventArgs) Handles txtTargetCount.LostFocus
 
         Try
-            If txtTargetCount.Text.Length <= 0 Then
+            If txtTargetCount.Text.Length <= 0 OrElse txtTargetCount.Text = NO_TARGET Then
                 m_objItem.iTargetWordCount = 0
                 txtTargetCount.Text = NO_TARGET
+                DrawGraph()
             End If
 
             If txtTargetCount.Text = NO_TARGET Then Exit Sub
@@ -156,10 +158,16 @@ Partial Public Class ctlUDProductivity
     Private Sub btDraw_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles btDraw.Click
 
         If txtTargetCount.Text <> "" AndAlso txtTargetCount.Text <> NO_TARGET Then
-            If CInt(txtTargetCount.Text) < 100 Then
-                modMain.ProductMessageBox("The minimum word count you can target is 100. To help this has been set to 100", MsgBoxStyle.OkOnly, "RalleDor")
-                txtTargetCount.Text = 100
-            End If
+            Try
+                If CInt(txtTargetCount.Text) < 100 Then
+                    modMain.ProductMessageBox("The minimum word count you can target is 100. To help this has been set to 100", MsgBoxStyle.OkOnly, "RalleDor")
+                    txtTargetCount.Text = 100
+                End If
+            Catch ex As OverflowException
+                modMain.ProductMessageBox("The number of words is too large", MsgBoxStyle.OkOnly, "RalleDor")
+                txtTargetCount.Focus()
+                Exit Sub
+            End Try
             If CInt(txtTargetCount.Text) <= 0 Then Exit Sub
         Else
             modMain.ProductMessageBox("Please set the number of words", MsgBoxStyle.OkOnly, "RalleDor")
@@ -189,7 +197,7 @@ Partial Public Class ctlUDProductivity
 
         ' Nothing is saved or redrawn unless both the count (at least 100) and the date pass. Bad
         ' input leaves the stored target as it was.
-        If txtTargetCount.Text = "" OrElse CInt(txtTargetCount.Text) < 100 Then Exit Sub
+        If txtTargetCount.Text = "" OrElse txtTargetCount.Text = NO_TARGET OrElse CInt(txtTargetCount.Text) < 100 Then Exit Sub
 
         If dtTarget.SelectedDate Is Nothing OrElse dtTarget.SelectedDate < DateAdd(DateInterval.Day, 1, Now) Then
             Exit Sub
