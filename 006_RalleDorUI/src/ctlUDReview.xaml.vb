@@ -20,7 +20,8 @@ Public Class ctlUDReview
     Try
       objXPS.LoadFlowDocumentIntoDocumentViewer(objFD, objFDR, True)
     Catch ex As System.Exception
-
+      BusyIndicator.ShowBusyIndicator(False, "", Nothing)
+      ProductMessageBox("Unable to load document: " & ex.Message, MsgBoxStyle.OkOnly, "RalleDor")
     End Try
 
     BusyIndicator.ShowBusyIndicator(False, "", Nothing)
