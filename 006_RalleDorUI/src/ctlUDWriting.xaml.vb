@@ -73,6 +73,12 @@ Public Class ctlUDWriting
         Me.objThoughts.Restricted = bRestricted
 
         ' Calculate graphs
+        ' DrawGraphs may drop the field on the timer thread at any moment, so a copy is stopped.
+        Dim objOldTimer As Timers.Timer = Me.m_objGraphTimer
+        If objOldTimer IsNot Nothing Then
+            objOldTimer.Stop()
+            objOldTimer.Dispose()
+        End If
         Me.m_objGraphTimer = New Timers.Timer(200)
         ' Elapsed fires on a thread-pool thread, so DrawGraphs has to hop to the UI thread itself.
         Me.m_objGraphTimer.Enabled = True
