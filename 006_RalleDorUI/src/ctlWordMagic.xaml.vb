@@ -45,7 +45,12 @@ Public Class ctlWordMagic
 
         spResults.Children.Clear()
 
-        CheckLoadDictionary()
+        If CheckLoadDictionary() = False Then
+            Dim objTextBlock As New TextBlock
+            objTextBlock.Text = "Dictionary could not be loaded."
+            spResults.Children.Add(objTextBlock)
+            Exit Sub
+        End If
 
         AddResultHeaderEntry("Dictionary and Thesaurus")
 
@@ -217,6 +222,7 @@ Public Class ctlWordMagic
             End If
             Return True
         Catch ex As Exception
+            BusyIndicator.ShowBusyIndicator(False, "", Nothing)
         End Try
         Return False
     End Function
