@@ -24,6 +24,7 @@ Partial Public Class dlgColorPicker
     ''' Clicking elsewhere closes the dialog without raising ColorSelected, so no color is reported.
     ''' </summary>
     Private Sub Window_LostFocus(sender As Object, e As RoutedEventArgs) Handles Me.LostFocus
+        If Me.IsKeyboardFocusWithin Then Return
         Me.Close()
     End Sub
     Public Event ColorSelected(ByVal Brush As Brush)
