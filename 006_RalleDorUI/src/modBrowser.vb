@@ -27,17 +27,17 @@ Friend Module modBrowser
     End Function
     Friend Function BrowserGetDomainFromURL(ByVal szURL As String, Optional ByVal bSubDomain As Boolean = False) As String
         szURL = modBrowser.VerifyRepairURL(szURL)
-        Dim regex As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("://(?<host>([a-z\d][-a-z\d]*[a-z\d]\.)*[a-z][-a-z\d]+[a-z])")
+        Dim regex As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("://(?<host>([a-z\d][-a-z\d]*[a-z\d]\.)*[a-z][-a-z\d]+[a-z])", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If regex.IsMatch(szURL) Then
             szURL = regex.Match(szURL).Result("${host}")
             If bSubDomain Then
                 Dim arrSplit() As String = Split(szURL, ".")
                 If arrSplit.Length > 0 Then
-                    Return arrSplit(arrSplit.Length - 1)
+                    Return arrSplit(0)
                 End If
             End If
         End If
-        szURL = Replace(szURL, "www.", "")
+        szURL = Replace(szURL, "www.", "", Compare:=CompareMethod.Text)
         Return szURL
     End Function
 End Module
