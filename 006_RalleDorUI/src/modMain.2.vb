@@ -160,6 +160,9 @@ Partial Module modMain
         mi.Command = command
         If bUseHeaderAsParam = True Then mi.CommandParameter = header
 
+        'enable
+        mi.IsEnabled = bEnabled
+
         Return mi
     End Function
 
@@ -247,8 +250,8 @@ Partial Module modMain
     ''' </summary>
     Public Function ClipString(ByVal szString As String, ByVal iLength As Integer, Optional ByVal cClip As Char = "."c) As String
         ' iLength counts the three clip characters, e.g. "Hello world" with 8 gives "Hello...";
-        ' iLength below 3 makes Substring throw.
-        If (szString.Length <= (iLength - 3)) Then Return szString
+        ' clipping with iLength below 3 makes Substring throw.
+        If (szString.Length <= iLength) Then Return szString
         Return (szString.Substring(0, iLength - 3) & cClip & cClip & cClip)
     End Function
 
@@ -258,9 +261,10 @@ Partial Module modMain
         ' up as "<assembly>.readme.txt".
         Dim resourceName As String = String.Format("{0}.{1}", asm.GetName().Name, szResource)
         Dim resourceNames() As String = asm.GetManifestResourceNames()
-        Dim r As StreamReader = New StreamReader(asm.GetManifestResourceStream(resourceName))
+        Using r As StreamReader = New StreamReader(asm.GetManifestResourceStream(resourceName))
 
-        Return r.ReadToEnd()
+            Return r.ReadToEnd()
+        End Using
     End Function
 
     Public Function GetWebDomainFromURL(ByVal szURL As String) As String
