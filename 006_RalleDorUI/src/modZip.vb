@@ -10,7 +10,7 @@ Module modZip
     ''' </summary>
     Public Function ZipAddStreamToDocumentBackup(ByVal szFilePath As String, ByVal objStream As MemoryStream) As Boolean
         Dim bSuccess As Boolean
-        Dim zipFile As ZipLib.ZipFile
+        Dim zipFile As ZipLib.ZipFile = Nothing
 
         Try
             zipFile = New ZipLib.ZipFile(szFilePath)
@@ -20,6 +20,8 @@ Module modZip
             bSuccess = True
         Catch ex As Exception
             bSuccess = False
+        Finally
+            If zipFile IsNot Nothing Then zipFile.Dispose()
         End Try
 
         Return bSuccess
@@ -30,62 +32,66 @@ Module modZip
     ''' </summary>
     Public Function ZipGetDocumentBackupContents(ByVal szFilePath As String) As List(Of String)
         Dim lst As New List(Of String)
-        Dim zipFile As New ZipLib.ZipFile(szFilePath)
+        Using zipFile As New ZipLib.ZipFile(szFilePath)
 
-        If zipFile Is Nothing Then Return Nothing
+            If zipFile Is Nothing Then Return Nothing
 
-        For Each entry In zipFile
-            lst.Add(entry.FileName)
-        Next
+            For Each entry In zipFile
+                lst.Add(entry.FileName)
+            Next
 
+        End Using
         Return lst
     End Function
 
     Public Function ZipDeleteDocumentFromBackup(ByVal szFilePath As String, ByVal szDocument As String) As Boolean
-        Dim zipFile As New ZipLib.ZipFile(szFilePath)
+        Using zipFile As New ZipLib.ZipFile(szFilePath)
 
-        If zipFile Is Nothing Then Return False
+            If zipFile Is Nothing Then Return False
 
-        Dim entryToDelete As ZipLib.ZipEntry = Nothing
+            Dim entryToDelete As ZipLib.ZipEntry = Nothing
 
-        ' Exact, case-sensitive match on the entry name; the first match is used.
-        For Each entry In zipFile
-            If entry.FileName = szDocument Then
-                entryToDelete = entry
-                Exit For
-            End If
-        Next
+            ' Exact, case-sensitive match on the entry name; the first match is used.
+            For Each entry In zipFile
+                If entry.FileName = szDocument Then
+                    entryToDelete = entry
+                    Exit For
+                End If
+            Next
 
-        ' Nothing is saved when no entry has that name, so the archive file is left untouched.
-        If entryToDelete Is Nothing Then Return False
+            ' Nothing is saved when no entry has that name, so the archive file is left untouched.
+            If entryToDelete Is Nothing Then Return False
 
-        zipFile.RemoveEntry(entryToDelete)
-        zipFile.Save()
+            zipFile.RemoveEntry(entryToDelete)
+            zipFile.Save()
 
+        End Using
         Return True
     End Function
 
     Public Function ZipExtractDocumentFromBackup(ByVal szFilePath As String, ByVal szDocument As String) As System.IO.MemoryStream
-        Dim zipFile As New ZipLib.ZipFile(szFilePath)
         Dim entryToExtract As ZipLib.ZipEntry = Nothing
         Dim ms As System.IO.MemoryStream
 
-        If zipFile Is Nothing Then Return Nothing
+        Using zipFile As New ZipLib.ZipFile(szFilePath)
 
-        For Each entry In zipFile
-            If entry.FileName = szDocument Then
-                entryToExtract = entry
-                Exit For
-            End If
-        Next
+            If zipFile Is Nothing Then Return Nothing
 
-        If entryToExtract Is Nothing Then Return Nothing
+            For Each entry In zipFile
+                If entry.FileName = szDocument Then
+                    entryToExtract = entry
+                    Exit For
+                End If
+            Next
 
-        ms = New System.IO.MemoryStream
-        entryToExtract.Extract(ms)
-        ' Rewound so the caller reads from the start.
-        ms.Position = 0
+            If entryToExtract Is Nothing Then Return Nothing
 
+            ms = New System.IO.MemoryStream
+            entryToExtract.Extract(ms)
+            ' Rewound so the caller reads from the start.
+            ms.Position = 0
+
+        End Using
         Return ms
     End Function
 
