@@ -137,6 +137,7 @@ Partial Public Class tbButtonSmallLabel
         ' LeftMouseClicked is raised only on release.
         If (isToggleButton) Then
             isTogglePressed = Not (isTogglePressed)
+            RaiseEvent ButtonToggled(isTogglePressed)
         Else
             SetButtonDown()
         End If
@@ -197,7 +198,7 @@ Partial Public Class tbButtonSmallLabel
 
 
     ''' <summary>
-    ''' An unpressed toggle shows the raised look while Mouse.DirectlyOver reports an element, and
+    ''' An unpressed toggle shows the raised look while the pointer is over this button, and
     ''' the quiet look otherwise.
     ''' </summary>
     Private Sub SetButtonToToggleValue()
@@ -205,7 +206,7 @@ Partial Public Class tbButtonSmallLabel
         If (m_isTogglePressed) Then
             SetButtonDown()
         Else
-            If (Mouse.DirectlyOver IsNot Nothing) Then
+            If (Me.IsMouseOver) Then
                 SetButtonUp()
             Else
                 SetButtonQuiet()
