@@ -102,7 +102,7 @@ Public Class clsFromXML
             Try
                 Dim objNode = m_objRootNode.SelectSingleNode("Name")
                 If objNode Is Nothing Then Return ""
-                Return CType(objNode.InnerText, String)
+                Return objNode.InnerText
             Catch pEx As Exception
             End Try
             Return ""
