@@ -94,7 +94,7 @@ Public Class PublishMain
     ''' This handles the Back button. On the first tab it closes the wizard, and from Compile it
     ''' returns to Includes, skipping Sectioning.
     ''' </summary>
-    Private Sub btCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles btBack.Click
+    Private Sub btBack_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles btBack.Click
         Select Case m_Tab
             Case eTabs.Format
                 Me.Close()

@@ -22,7 +22,7 @@ Public Class ctlBackupContents
         For i = lstBackups.Count - 1 To 0 Step -1
             Dim objItem As New ctlBackupContentItem(lstBackups.Item(i))
             AddHandler objItem.RestoreMeRequest, AddressOf RestoreBackup
-            AddHandler objItem.DeleteMeRequest, AddressOf DeleteSnapshot
+            AddHandler objItem.DeleteMeRequest, AddressOf DeleteBackup
             wpBackups.Children.Add(objItem)
         Next
     End Sub
@@ -53,7 +53,7 @@ Public Class ctlBackupContents
         modMain.ProductMessageBox("We are sorry but it was not possible to restore " & szTimestamp & " from your backup.", MsgBoxStyle.OkOnly, "RalleDor")
     End Sub
 
-    Private Sub DeleteSnapshot(ByVal szTimestamp As String)
+    Private Sub DeleteBackup(ByVal szTimestamp As String)
         Dim bResponse As MsgBoxResult
         bResponse = modMain.ProductMessageBox("You are about to permanently delete the backup from " & szTimestamp & "." & vbNewLine & vbNewLine & _
                                       "Are you sure?", MsgBoxStyle.YesNoCancel, "RalleDor")

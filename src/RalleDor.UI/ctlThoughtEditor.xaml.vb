@@ -210,7 +210,7 @@ Public Class ctlThoughtEditor
     Private bCanvasMove As Boolean = False
     Private ptMouseMove As Point
 
-    Private Sub objTV_MouseLeftButtonDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles objCanvas.MouseLeftButtonDown
+    Private Sub objCanvas_MouseLeftButtonDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles objCanvas.MouseLeftButtonDown
         objCanvas.Cursor = Cursors.ScrollAll
         bCanvasMove = True
         ' The position is taken relative to the scroll viewer because the canvas itself shifts as
@@ -218,12 +218,12 @@ Public Class ctlThoughtEditor
         ptMouseMove = Mouse.GetPosition(svTV)
     End Sub
 
-    Private Sub objTV_MouseLeftButtonUp(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles objCanvas.MouseLeftButtonUp
+    Private Sub objCanvas_MouseLeftButtonUp(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles objCanvas.MouseLeftButtonUp
         objCanvas.Cursor = Cursors.Arrow
         bCanvasMove = False
     End Sub
 
-    Private Sub objTV_MouseMove(sender As System.Object, e As System.Windows.Input.MouseEventArgs) Handles objCanvas.MouseMove
+    Private Sub objCanvas_MouseMove(sender As System.Object, e As System.Windows.Input.MouseEventArgs) Handles objCanvas.MouseMove
 
         ' Panning stops when the button is up or an item on the board is being dragged, so moving
         ' an item does not also scroll the board.
@@ -252,18 +252,18 @@ Public Class ctlThoughtEditor
 
     End Sub
 
-    Private Sub objTV_MouseEnter(sender As System.Object, e As System.Windows.Input.MouseEventArgs) Handles objCanvas.MouseEnter
+    Private Sub objCanvas_MouseEnter(sender As System.Object, e As System.Windows.Input.MouseEventArgs) Handles objCanvas.MouseEnter
         If e.LeftButton <> MouseButtonState.Pressed Then Exit Sub
         ' Coming back onto the board with the button still held resumes panning from the entry
         ' point. The arguments are not used, so Nothing is passed.
-        objTV_MouseLeftButtonDown(Nothing, Nothing)
+        objCanvas_MouseLeftButtonDown(Nothing, Nothing)
     End Sub
 
-    Private Sub objTV_MouseLeave(sender As System.Object, e As System.Windows.Input.MouseEventArgs) Handles objCanvas.MouseLeave
+    Private Sub objCanvas_MouseLeave(sender As System.Object, e As System.Windows.Input.MouseEventArgs) Handles objCanvas.MouseLeave
         If e.LeftButton <> MouseButtonState.Pressed Then Exit Sub
         ' Leaving the board with the button held ends panning, so a later move does not jump by
         ' the distance travelled outside.
-        objTV_MouseLeftButtonUp(Nothing, Nothing)
+        objCanvas_MouseLeftButtonUp(Nothing, Nothing)
     End Sub
 
     'Thought redirection

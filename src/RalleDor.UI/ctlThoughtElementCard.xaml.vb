@@ -63,7 +63,7 @@ Partial Public Class ctlThoughtElementCard
         End Set
     End Property
 
-    Private Sub blah(ByVal szName As String) Handles m_objElement.NameChanged
+    Private Sub m_objElement_NameChanged(ByVal szName As String) Handles m_objElement.NameChanged
         txtLabel.Text = szName
         txtLabel.ToolTip = szName
     End Sub

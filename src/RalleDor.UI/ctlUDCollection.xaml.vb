@@ -68,17 +68,17 @@ Partial Public Class ctlUDCollection
 
     Private Sub AddElementGroup(ByVal objList As UDObjectCollection, ByVal szTitle As String)
         ' These locals shadow the field, so this loop never touches the bound collection field.
-        Dim m_objItem As UDElement
-        Dim m_objWrapper As ctlListViewItem
+        Dim objElement As UDElement
+        Dim objWrapper As ctlListViewItem
 
         ' Clearing first keeps repeated binds from stacking duplicate tiles.
         wpChildren.Children.Clear()
 
         If objList.objChildren.Count > 0 Then
 
-            For Each m_objItem In objList.objChildren
-                m_objWrapper = New ctlListViewItem(m_objItem, ctlListViewItem.eStyle.Normal, "")
-                wpChildren.Children.Add(m_objWrapper)
+            For Each objElement In objList.objChildren
+                objWrapper = New ctlListViewItem(objElement, ctlListViewItem.eStyle.Normal, "")
+                wpChildren.Children.Add(objWrapper)
             Next
         End If
 
