@@ -43,7 +43,7 @@ Public Class dlgCharacterNames : Inherits Window
         DataContext = Me
     End Sub
     '//
-    Private Sub NewElement_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub dlgCharacterNames_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' The page indexes start at -1, so these calls build and show page 0 of each list
         ' before the user clicks anything.
         btFirstNameNext_Click(Nothing, Nothing)

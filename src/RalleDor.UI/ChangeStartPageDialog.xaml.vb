@@ -9,7 +9,7 @@ Public Class ChangeStartPageDialog
         m_pCaller = pCaller
         Me.Owner = System.Windows.Application.Current.MainWindow
     End Sub
-    Private Sub ChangeHomepage_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub ChangeStartPageDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         'position
         Me.Top = m_pCaller.Y
         ' The dialog's right edge sits 20 px past the caller point. For example, X=500 with Width

@@ -33,7 +33,7 @@ Public Class ThoughtExportDialog
     End Sub
 
     'Overrides
-    Private Sub ThoughtPrintDialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub ThoughtExportDialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         'Keep a reference to the Main window
         m_objMainAppWindow = Application.Current.MainWindow
         ' Print and Save both finish through btCancel_Click, which puts the saved main window back

@@ -307,7 +307,7 @@ Public Class clsGenericCanvas
         BackgroundStyle = m_BackgroundStyle
     End Sub
 
-    Protected Sub clsPlanningCanvas_SizeChanged(ByVal sender As Object, ByVal e As System.Windows.SizeChangedEventArgs) Handles Me.SizeChanged
+    Protected Sub clsGenericCanvas_SizeChanged(ByVal sender As Object, ByVal e As System.Windows.SizeChangedEventArgs) Handles Me.SizeChanged
         ' Only the graph brush depends on the canvas size; the cork image brush is left alone.
         If BackgroundStyle = eBackgroundStyle.Graph Then Background = CanvasGridBrush()
 

@@ -590,7 +590,7 @@ Partial Public Class ctlEditor : Inherits UserControl
     ''' <summary>
     ''' Handle find request
     ''' </summary>
-    Private Sub objFindReplace_FindRequest(szFind As String, bBackward As Boolean, bAllSections As Boolean, bCaseSensitive As Boolean) Handles objWords.FindRequest
+    Private Sub objWords_FindRequest(szFind As String, bBackward As Boolean, bAllSections As Boolean, bCaseSensitive As Boolean) Handles objWords.FindRequest
         If bBackward Then
             ' Going backwards
             If Not objNRTB.FindLast(szFind, bCaseSensitive) Then
@@ -652,7 +652,7 @@ Partial Public Class ctlEditor : Inherits UserControl
     ''' <summary>
     ''' Handle replace request
     ''' </summary>
-    Private Sub objFindReplace_FindReplaceRequest(szFind As String, szReplace As String, bReplaceAll As Boolean, bAllSections As Boolean, bCaseSensitive As Boolean) Handles objWords.FindReplaceRequest
+    Private Sub objWords_FindReplaceRequest(szFind As String, szReplace As String, bReplaceAll As Boolean, bAllSections As Boolean, bCaseSensitive As Boolean) Handles objWords.FindReplaceRequest
         If bReplaceAll = False Then
             ' Replace the next occurance
             If Not objNRTB.ReplaceFindNext(szFind, szReplace, bCaseSensitive) Then

@@ -63,7 +63,7 @@ Partial Public Class ctlListViewItem
     ''' control again. With no name override, m_objItem must be set. With no image given, m_objItem
     ''' must also be set.
     ''' </summary>
-    Private Sub ctlThoughtListItem_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub ctlListViewItem_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         If m_szNameOverride <> "" Then
             Me.txtTitle.Text = m_szNameOverride
         Else

@@ -32,7 +32,7 @@ Partial Public Class ctlRalleDorNavigator
     ''' Hands the explorer's collection to the quick view, so both work on the same documents
     ''' instead of separate lists.
     ''' </summary>
-    Private Sub ctlMainExplorer_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub ctlRalleDorNavigator_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         'Load qview instructions...
         objQuickView.objUDocs = objUDocs
     End Sub

@@ -15,7 +15,7 @@ Partial Public Class ctlSectionListViewItemTicked
 
     End Sub
 
-    Private Sub ctlSectionListItem_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub ctlSectionListViewItemTicked_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Me.imgSection.ToolTip = m_objSection.txtName
         Me.txtTitle.Text = m_objSection.txtName
         ' Ticking on first load fires Checked, so every section shown starts included in

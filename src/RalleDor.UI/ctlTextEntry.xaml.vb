@@ -290,7 +290,7 @@ Public Class ctlTextEntry
         RaiseEvent SelectionChanged(sender, e)
     End Sub
 
-    Private Sub LanguageRichTextBox_GotFocus(sender As Object, e As RoutedEventArgs) Handles Me.GotFocus
+    Private Sub ctlTextEntry_GotFocus(sender As Object, e As RoutedEventArgs) Handles Me.GotFocus
         ' Focus given to the control is passed on to the inner box.
         rtb.Focus()
     End Sub

@@ -127,7 +127,7 @@ Public Class ctlUDSection
     ''' <summary>
     ''' bCompleted tells the editor whether the new section was added.
     ''' </summary>
-    Private Sub objNRTB_CropCreateSectionRequest(ByVal objFD As System.Windows.Documents.FlowDocument, ByVal bSubsection As Boolean, ByRef bCompleted As Boolean) Handles objProse.CropCreateSectionRequest
+    Private Sub objProse_CropCreateSectionRequest(ByVal objFD As System.Windows.Documents.FlowDocument, ByVal bSubsection As Boolean, ByRef bCompleted As Boolean) Handles objProse.CropCreateSectionRequest
         bCompleted = Me.objItem.AddCroppedSection(objFD, bSubsection)
   End Sub
 End Class
