@@ -247,7 +247,7 @@ Public Class clsGenericCanvas
         If m_iGridPitch = 0 Then m_iGridPitch = 20
 
         Dim r As New Rect(0, 0, m_iGridPitch, m_iGridPitch)
-        Dim stycColor As SolidColorBrush = Brushes.LightGray
+        Dim objLineBrush As SolidColorBrush = Brushes.LightGray
 
         Dim iThickness As Double = 1
 
@@ -262,7 +262,7 @@ Public Class clsGenericCanvas
         m_gridTile.ViewportUnits = BrushMappingMode.Absolute
 
         Dim objDrawing As New GeometryDrawing
-        objDrawing.Pen = New Pen(stycColor, iThickness)
+        objDrawing.Pen = New Pen(objLineBrush, iThickness)
 
         Dim lines As New GeometryGroup()
 

@@ -458,12 +458,12 @@ Partial Public Class ctlEditor : Inherits UserControl
 
         ' A caret inside an InlineUIContainer with a child gets a resize adorner. Moving anywhere
         ' else removes it, so at most one resizer exists at a time.
-        Dim obkUIC As InlineUIContainer = clsEditorHelpers.GetInlineUIContainerFromPosition(oRtb.Selection.Start)
-        If obkUIC IsNot Nothing Then
+        Dim objUIC As InlineUIContainer = clsEditorHelpers.GetInlineUIContainerFromPosition(oRtb.Selection.Start)
+        If objUIC IsNot Nothing Then
             ' Its an UIC thing
-            If obkUIC.Child IsNot Nothing Then
+            If objUIC.Child IsNot Nothing Then
                 ' Add image resize adorner
-                CreateImageResizer(obkUIC)
+                CreateImageResizer(objUIC)
             End If
         Else
             ' Can kill it now, not within an UIC
@@ -492,8 +492,8 @@ Partial Public Class ctlEditor : Inherits UserControl
 
     Private Sub InsertImage() Handles objToolbar.Request_ImageInsert
         ' Pop open a browse window
-        Dim obcBFF As New clsBrowseForFile
-        Dim szPath As String = obcBFF.BrowseForImageFile("Import Image File", "")
+        Dim objBrowse As New clsBrowseForFile
+        Dim szPath As String = objBrowse.BrowseForImageFile("Import Image File", "")
         ' An empty path means the browse dialog was cancelled.
         If szPath = "" Then Exit Sub
 
@@ -522,7 +522,7 @@ Partial Public Class ctlEditor : Inherits UserControl
 #Region "Live Image Resizing"
 
     Private m_objResizer As clsEditorItemResizer = Nothing
-    Private Sub CreateImageResizer(obkUIC As InlineUIContainer)
+    Private Sub CreateImageResizer(objUIC As InlineUIContainer)
         ' GetAdornerLayer returns Nothing when no adorner layer exists above the editor in the
         ' visual tree; then no resizer is shown.
         Dim layer As AdornerLayer = AdornerLayer.GetAdornerLayer(objNRTB.NativeRTB)
@@ -532,7 +532,7 @@ Partial Public Class ctlEditor : Inherits UserControl
         ' screen with no way to remove it.
         If m_objResizer IsNot Nothing Then layer.Remove(m_objResizer)
 
-        m_objResizer = New clsEditorItemResizer(obkUIC.Child)
+        m_objResizer = New clsEditorItemResizer(objUIC.Child)
         layer.Add(m_objResizer)
     End Sub
 
@@ -687,8 +687,8 @@ Partial Public Class ctlEditor : Inherits UserControl
                 ' This objects find or replace all will be out of the scope and FindReplaceAll
                 objNRTB.ReplaceAll(szFind, szReplace, bCaseSensitive)
             Else
-                Dim obdDoc As UDContainer = objSelectedItem.objDocument
-                If modMain.ProductMessageBox("You are about to find all occurances of '" & szFind & "' and replace them with '" & szReplace & "' in the complete document '" & obdDoc.txtName & "'" & vbCrLf & vbCrLf & "Are you sure?", _
+                Dim objDoc As UDContainer = objSelectedItem.objDocument
+                If modMain.ProductMessageBox("You are about to find all occurances of '" & szFind & "' and replace them with '" & szReplace & "' in the complete document '" & objDoc.txtName & "'" & vbCrLf & vbCrLf & "Are you sure?", _
                                 MsgBoxStyle.YesNoCancel, "RalleDor") <> MsgBoxResult.Yes Then Exit Sub
 
                 ' Write any current changes to the dataobject incase among the changes is text in our find and replace list so the correct changes are carrired out
@@ -701,16 +701,16 @@ Partial Public Class ctlEditor : Inherits UserControl
                 BusyIndicator.ShowBusyIndicator(True, "Replacing", Nothing)
                 ' iCount comes only from the data-level replace; the editor's ReplaceAll above is
                 ' not counted.
-                Dim iCount As Integer = obdDoc.objWriting.FindReplaceAll(szFind, szReplace, bCaseSensitive)
+                Dim iCount As Integer = objDoc.objWriting.FindReplaceAll(szFind, szReplace, bCaseSensitive)
                 BusyIndicator.ShowBusyIndicator(False, "", Nothing)
 
                 ' For example, 3 gives "3 occurances", and 1 is switched to the singular form
                 ' below.
-                Dim objInCount As String = CStr(iCount) & " occurances"
-                If iCount = 1 Then objInCount = "1 occurance"
+                Dim szCount As String = CStr(iCount) & " occurances"
+                If iCount = 1 Then szCount = "1 occurance"
 
                 ' Inform user of changes
-                ProductMessageBox(objInCount & " of '" & szFind & "' have been replaced with '" & szReplace & "' in '" & obdDoc.txtName & "'", MsgBoxStyle.OkOnly, "RalleDor")
+                ProductMessageBox(szCount & " of '" & szFind & "' have been replaced with '" & szReplace & "' in '" & objDoc.txtName & "'", MsgBoxStyle.OkOnly, "RalleDor")
             End If
         End If
     End Sub

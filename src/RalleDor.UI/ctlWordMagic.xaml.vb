@@ -117,8 +117,8 @@ Public Class ctlWordMagic
             Next
         End If
 
-        For Each objsimmillarwordrecord As clsWordDictionary.clsMeaningFileRecord In objMeaning.objSimilarWordRecords
-            AddThesaurusWords(objsimmillarwordrecord, objTheslist)
+        For Each objSimilarRecord As clsWordDictionary.clsMeaningFileRecord In objMeaning.objSimilarWordRecords
+            AddThesaurusWords(objSimilarRecord, objTheslist)
         Next
 
         If objTheslist.Count > 0 Then

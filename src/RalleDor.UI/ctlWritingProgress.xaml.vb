@@ -36,8 +36,8 @@ Public Class ctlWritingProgress
             sTarget.Title = "Target"
 
             Dim sProjected As New System.Windows.Controls.DataVisualization.Charting.LineSeries
-            Dim colPojected As New VB.Collection
-            sProjected.ItemsSource = colPojected
+            Dim colProjected As New VB.Collection
+            sProjected.ItemsSource = colProjected
             sProjected.IndependentValueBinding = New System.Windows.Data.Binding("Key")
             sProjected.DependentValueBinding = New System.Windows.Data.Binding("Value")
             sProjected.Title = "Projected"
@@ -126,7 +126,7 @@ Public Class ctlWritingProgress
                 Dim sLabel As String = dt.ToString("dd MMM")
                 colTarget.Add(New Generic.KeyValuePair(Of String, Single)(sLabel, dTargetGradient * i + m_objList(0).iCount))
                 If iProjectedDays > 0 Then
-                    colPojected.Add(New Generic.KeyValuePair(Of String, Single)(sLabel, dProjectedGradient * i + m_objList(0).iCount))
+                    colProjected.Add(New Generic.KeyValuePair(Of String, Single)(sLabel, dProjectedGradient * i + m_objList(0).iCount))
                 End If
 
             Next
