@@ -77,7 +77,7 @@ Public Class clsFile
     Public Function ReadEmbeddedFile(ByVal szFilename As String) As Byte()
         Dim a As Assembly = Assembly.GetEntryAssembly
         Dim szDelim As String = "."
-        Dim szMyName As String = Replace(a.GetName.Name.ToString, " ", "_")
+        Dim szMyName As String = Replace(a.GetName.Name, " ", "_")
 
         Dim stream As Stream = a.GetManifestResourceStream(szMyName & szDelim & szFilename)
         Dim sNames() As String

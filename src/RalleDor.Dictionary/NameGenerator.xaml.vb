@@ -324,7 +324,7 @@ Partial Public Class NameGeneratorControl
             objCollection.Clear()
 
             Dim assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            Dim szAsm As String = assembly.GetName.Name.ToString
+            Dim szAsm As String = assembly.GetName.Name
             Dim stream As System.IO.Stream = assembly.GetManifestResourceStream(szAsm & "." & szFile)
             If stream IsNot Nothing Then
                 ' The name files are read as UTF-8.

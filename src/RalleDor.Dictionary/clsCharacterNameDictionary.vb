@@ -107,7 +107,7 @@ Public Class clsCharacterNameDictionary
             objCollection.Clear()
 
             Dim assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            Dim szAsm As String = assembly.GetName.Name.ToString
+            Dim szAsm As String = assembly.GetName.Name
             ' Resources are looked up as the assembly name, a dot and the file name.
             Dim stream As System.IO.Stream = assembly.GetManifestResourceStream(szAsm & "." & szFile)
             If stream IsNot Nothing Then

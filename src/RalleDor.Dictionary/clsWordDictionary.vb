@@ -151,7 +151,7 @@ Public Class clsWordDictionary
             If (m_bLoaded = True) Then Return True
 
             Dim assem As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            Dim szAssemName As String = assem.GetName.Name.ToString()
+            Dim szAssemName As String = assem.GetName.Name
             Dim szResourceName As String = szAssemName & ".word_dictionary_embedded.dat"
             Dim fs As IO.Stream = assem.GetManifestResourceStream(szResourceName)
 
@@ -215,7 +215,7 @@ Public Class clsWordDictionary
 
         Catch exErr As Exception
 
-            m_szLastError = "Dictionary Lookup loading failed: " & exErr.Message.ToString()
+            m_szLastError = "Dictionary Lookup loading failed: " & exErr.Message
             Return False
         End Try
     End Function
@@ -272,7 +272,7 @@ Public Class clsWordDictionary
 
             Return objMeanings
         Catch exErr As Exception
-            m_szLastError = exErr.Message.ToString()
+            m_szLastError = exErr.Message
             Return Nothing
         End Try
     End Function
@@ -298,7 +298,7 @@ Public Class clsWordDictionary
 
             Return objRhymes
         Catch exErr As Exception
-            m_szLastError = "Dictionary Lookup loading failed: " & exErr.Message.ToString()
+            m_szLastError = "Dictionary Lookup loading failed: " & exErr.Message
             Return Nothing
         End Try
     End Function
@@ -383,7 +383,7 @@ Public Class clsWordDictionary
         'file offsets of similar records
         Dim lSimilarCount As Integer = objBinRdr.ReadInt32()
         For lFilePosition = 0 To lSimilarCount - 1
-            objMeaning.objFPSimilarRecords.Add(CLng(objBinRdr.ReadInt64()))
+            objMeaning.objFPSimilarRecords.Add(objBinRdr.ReadInt64())
         Next
         'type
         objMeaning.szType = objBinRdr.ReadChar()

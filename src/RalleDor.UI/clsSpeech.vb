@@ -75,7 +75,7 @@ Public Class clsSpeech
             Return True
 
         Catch ex As Exception
-            m_szError = ex.Message.ToString()
+            m_szError = ex.Message
             Return False
         End Try
     End Function
@@ -148,7 +148,7 @@ Public Class clsSpeech
                 Next
                 Return col
             Catch ex As Exception
-                RaiseEvent ErrorAlert(ex.Message.ToString())
+                RaiseEvent ErrorAlert(ex.Message)
                 Return Nothing
             End Try
         End Function
@@ -181,7 +181,7 @@ Public Class clsSpeech
                 Return True
 
             Catch ex As Exception
-                RaiseEvent ErrorAlert(ex.Message.ToString)
+                RaiseEvent ErrorAlert(ex.Message)
                 Return False
             End Try
         End Function

@@ -56,7 +56,7 @@ Partial Public Class ctlTreeViewEditLabel
     Public Shared ReadOnly IsEditingProperty As System.Windows.DependencyProperty = DependencyProperty.Register("IsEditing", _
                                                                                     GetType(Boolean), GetType(ctlTreeViewEditLabel), _
                                                                                     New FrameworkPropertyMetadata( _
-                                                                                        CType(False, Boolean), _
+                                                                                        False, _
                                                                                         FrameworkPropertyMetadataOptions.Inherits, _
                            New PropertyChangedCallback(AddressOf ctlTreeViewEditLabel.IsEditingPropertyChangedHandler), Nothing))
 

@@ -62,7 +62,7 @@ Public Class ctlUDThought
   End Sub
 
   Public Sub SetTabIndex(ByVal TabIndex As Int16)
-    tbMain.SelectedIndex = CType(TabIndex, Integer)
+    tbMain.SelectedIndex = TabIndex
   End Sub
 
   ''' <summary>

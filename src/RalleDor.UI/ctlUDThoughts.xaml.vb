@@ -161,7 +161,7 @@ Public Class ctlUDThoughts
   End Sub
 
   Public Sub SetTabIndex(ByVal TabIndex As Int16)
-    tbMain.SelectedIndex = CType(TabIndex, Integer)
+    tbMain.SelectedIndex = TabIndex
   End Sub
 
   ''' <summary>
