@@ -80,9 +80,6 @@ Public Class clsFile
         Dim szMyName As String = Replace(a.GetName.Name, " ", "_")
 
         Dim stream As Stream = a.GetManifestResourceStream(szMyName & szDelim & szFilename)
-        Dim sNames() As String
-
-        sNames = a.GetManifestResourceNames
 
         Try
             If stream Is Nothing = False Then

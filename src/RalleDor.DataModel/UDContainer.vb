@@ -310,7 +310,6 @@ Public Class UDContainer
         If bTemp = False Then
             Return bTemp
         End If
-        Dim intCU As Integer = InStrRev(FilePath, "\")
         txtName = objFX.txtName
         ' Empty or invalid font values are ignored and the current defaults are kept. Loading does
         ' not fail because of them.

@@ -321,7 +321,6 @@ Module modMain
         ' The resource must exist, or the StreamReader constructor throws on the Nothing
         ' stream.
         Dim resourceName As String = String.Format("{0}.{1}", curAssembly.GetName.Name, szResource)
-        Dim resourceNames As String() = curAssembly.GetManifestResourceNames()
         Using reader = New StreamReader(curAssembly.GetManifestResourceStream(resourceName))
             Return reader.ReadToEnd
         End Using

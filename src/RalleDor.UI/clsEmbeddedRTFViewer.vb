@@ -53,8 +53,6 @@ Public Class clsEmbeddedRTFViewer
         ' "Help.rtf" give "App.Help.rtf".
         Dim res As String = String.Format("{0}.{1}", executingAssembly.GetName().Name, szResource)
 
-        Dim list As String() = executingAssembly.GetManifestResourceNames()
-
         ' A missing resource yields Nothing here and the StreamReader constructor throws, which
         ' SetContent catches.
         Using sr As New StreamReader(executingAssembly.GetManifestResourceStream(res))

@@ -10,9 +10,6 @@ Public Class clsFontSizeCombo
         Dim X As Integer = 6
         Do While X <= 120
 
-            Dim myNewItem As New ComboBoxItem()
-            myNewItem.Content = X & " pt"
-
             ' Items are plain Integers from 6 to 120, so the selection reads back as a number.
             Me.Items.Add(X)
             X = X + 1

@@ -142,7 +142,6 @@ Public Class clsSpeech
                 Dim col As New Collection
                 Dim col_ As System.Collections.ObjectModel.ReadOnlyCollection(Of System.Speech.Synthesis.InstalledVoice)
                 col_ = m_objSpeech.GetInstalledVoices
-                Dim szBuff(col_.Count - 1) As String
                 For i = 0 To col_.Count - 1
                     col.Add(col_.Item(i).VoiceInfo.Name)
                 Next

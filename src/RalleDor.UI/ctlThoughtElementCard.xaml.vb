@@ -175,7 +175,6 @@ Partial Public Class ctlThoughtElementCard
 
 
     Private Sub imgMove_DragOver(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles imgMove.DragOver
-        Dim br As Integer = 1
     End Sub
 
     Private Sub imgMove_MouseLeftButtonDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles imgMove.MouseLeftButtonDown
@@ -185,7 +184,7 @@ Partial Public Class ctlThoughtElementCard
             RaiseUndockMe(Me)
 
             Dim data As DataObject = New DataObject("ThoughtObject", Me)
-            Dim de As DragDropEffects = DragDrop.DoDragDrop(Me, data, DragDropEffects.All)
+            DragDrop.DoDragDrop(Me, data, DragDropEffects.All)
         End If
     End Sub
 

@@ -127,7 +127,6 @@ Public Partial Class ctlThoughtLink
         ' oid.
         If Me.cbThoughts.Items.Count <= 0 Then
             Dim objSelected As DataModel.UDThought = Nothing
-            Dim objThoughtContainer As DataModel.UDContainer = objSelectedItem.objDocument
             For Each objThought As DataModel.UDThought In objSelectedItem.objDocument.objAllThoughts
                 If objThought IsNot objCanvas.objThought Then
                     Me.cbThoughts.Items.Add(objThought)

@@ -167,7 +167,6 @@ Public Class ctlWordMagic
             If objList.Contains(szRhym) = False Then objList.Add(szRhym)
         Next
 
-        Dim objHeaderTextBlock As New TextBlock
         objText1.TextWrapping = TextWrapping.Wrap
 
         For intItem As Integer = 0 To objList.Count - 1

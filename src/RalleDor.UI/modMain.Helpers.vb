@@ -260,7 +260,6 @@ Partial Module modMain
         ' Manifest name is the entry assembly's name plus szResource, e.g. "readme.txt" is looked
         ' up as "<assembly>.readme.txt".
         Dim resourceName As String = String.Format("{0}.{1}", asm.GetName().Name, szResource)
-        Dim resourceNames() As String = asm.GetManifestResourceNames()
         Using r As StreamReader = New StreamReader(asm.GetManifestResourceStream(resourceName))
 
             Return r.ReadToEnd()
