@@ -24,13 +24,12 @@ Public Class UDHandler
 
         ' No path yet, or an explicit SaveAs, routes through the save dialog instead.
         If objUDoc.FilePath = "" Or bSaveAs Then Return Me.SaveAs(objUDoc)
-        Dim objVBFile As System.IO.File
 
         ' Only an existing read-only file blocks the save; a path with no file yet goes straight
         ' to SaveToFile.
-        If objVBFile.Exists(objUDoc.FilePath) Then
+        If System.IO.File.Exists(objUDoc.FilePath) Then
             ' The file exists, does it have any conflicting attributes?
-            Dim objAttributes As System.IO.FileAttributes = objVBFile.GetAttributes(objUDoc.FilePath)
+            Dim objAttributes As System.IO.FileAttributes = System.IO.File.GetAttributes(objUDoc.FilePath)
             If objAttributes And System.IO.FileAttributes.ReadOnly Then
                 modMain.ProductMessageBox("The file '" & objUDoc.FilePath & "' is marked as read-only and cannot be overwritten. Please use the SaveAs option to save this as a new document to a different location.", MsgBoxStyle.OkOnly, "RalleDor")
                 Return False

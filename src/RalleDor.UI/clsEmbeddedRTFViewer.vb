@@ -33,29 +33,29 @@ Public Class clsEmbeddedRTFViewer
             If ResourceFile = "" Then Exit Sub
             Dim s As String = GetResourceContentsFromEntryAssembly(ResourceFile)
             If s Is Nothing Then Exit Sub
-            Dim docx As New FlowDocument
+            Dim objFD As New FlowDocument
             Dim aE As New ASCIIEncoding
             ' ASCII encoding turns every character above 127 into '?', so only RTF held as plain
             ' ASCII loads intact.
             Dim mstream As MemoryStream = New MemoryStream(aE.GetBytes(s))
             If mstream Is Nothing Then Exit Sub
-            Dim oRange As New TextRange(docx.ContentStart, docx.ContentEnd)
+            Dim oRange As New TextRange(objFD.ContentStart, objFD.ContentEnd)
             oRange.Load(mstream, System.Windows.DataFormats.Rtf)
-            Document = docx
+            Document = objFD
         Catch ex As Exception
         End Try
     End Sub
 
     Private Function GetResourceContentsFromEntryAssembly(ByVal szResource As String) As String
-        Dim executingAssembly As Assembly = Assembly.GetEntryAssembly()
+        Dim entryAssembly As Assembly = Assembly.GetEntryAssembly()
 
         ' Resource names carry the assembly name as a prefix; e.g. assembly App and ResourceFile
         ' "Help.rtf" give "App.Help.rtf".
-        Dim res As String = String.Format("{0}.{1}", executingAssembly.GetName().Name, szResource)
+        Dim res As String = String.Format("{0}.{1}", entryAssembly.GetName().Name, szResource)
 
         ' A missing resource yields Nothing here and the StreamReader constructor throws, which
         ' SetContent catches.
-        Using sr As New StreamReader(executingAssembly.GetManifestResourceStream(res))
+        Using sr As New StreamReader(entryAssembly.GetManifestResourceStream(res))
             Return sr.ReadToEnd()
         End Using
     End Function

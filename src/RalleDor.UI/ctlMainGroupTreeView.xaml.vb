@@ -339,15 +339,15 @@ Partial Public Class ctlMainGroupTreeView
         If m_DragDropInProgress = False Then Exit Sub
         If m_objSelected Is Nothing Then Exit Sub
 
-        Dim objUDocOriginal As UDContainer = TryCast(sender.DataContext, UDContainer)
-        If objUDocOriginal Is Nothing Then Exit Sub
+        Dim objUDocTarget As UDContainer = TryCast(sender.DataContext, UDContainer)
+        If objUDocTarget Is Nothing Then Exit Sub
 
         ' Both the dragged item and the target must be top-level documents.
-        If objUDocs.Contains(m_objSelected) = False Or objUDocs.Contains(objUDocOriginal) = False Then Exit Sub
+        If objUDocs.Contains(m_objSelected) = False Or objUDocs.Contains(objUDocTarget) = False Then Exit Sub
 
         ' The dragged document takes the target's index. With [A,B,C], dropping C on A gives
         ' [C,A,B], and dropping A on C gives [B,C,A].
-        objUDocs.Move(objUDocs.IndexOf(m_objSelected), objUDocs.IndexOf(objUDocOriginal))
+        objUDocs.Move(objUDocs.IndexOf(m_objSelected), objUDocs.IndexOf(objUDocTarget))
         m_DragDropInProgress = False
 
         e.Handled = True

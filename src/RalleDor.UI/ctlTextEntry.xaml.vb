@@ -29,8 +29,8 @@ Public Class ctlTextEntry
         End Get
         Set(value As FlowDocument)
 
-            Dim objFlowDocumentClone As New clsFlowDocumentHandler
-            Me.rtb.Document = objFlowDocumentClone.CloneFlowDocumentObject(value)
+            Dim objFDH As New clsFlowDocumentHandler
+            Me.rtb.Document = objFDH.CloneFlowDocumentObject(value)
 
         End Set
     End Property

@@ -74,15 +74,15 @@ Partial Module modMain
 
         'check to see if RTF has content
         Dim objEncoding As New ASCIIEncoding
-        Dim objXamlMemoryStream As New MemoryStream(objEncoding.GetBytes(szRTF))
+        Dim objRtfMemoryStream As New MemoryStream(objEncoding.GetBytes(szRTF))
 
-        If objXamlMemoryStream Is Nothing Then
+        If objRtfMemoryStream Is Nothing Then
             Return New FlowDocument
         End If
 
         Dim tr As New TextRange(objFD.ContentStart, objFD.ContentEnd)
 
-        tr.Load(objXamlMemoryStream, DataFormats.Rtf)
+        tr.Load(objRtfMemoryStream, DataFormats.Rtf)
 
         Return objFD
     End Function
