@@ -16,7 +16,7 @@ Public Class UDProductivity : Inherits UDObjectCollection
     ''' Sentinel for "no target date". XMLWriteObject compares against this same value, so a
     ''' Target element is saved only once a real date has been set.
     ''' </summary>
-    Public dtTarget As Date = "#2000-01-01 00:00:00#"
+    Public dtTarget As Date = DEFAULT_DATE
     Public txtBackupFile As String = ""
     Public bShowBackupPanel As Boolean = False
     Public Event ShowBackupPanel()
@@ -88,7 +88,7 @@ Public Class UDProductivity : Inherits UDObjectCollection
         m_objThought.XMLWriteObject(objTX)
 
         '// Targets
-        If (iTargetWordCount > 100) And (dtTarget <> CDate("#2000-01-01 00:00:00#")) Then
+        If (iTargetWordCount > 100) And (dtTarget <> CDate(DEFAULT_DATE)) Then
 
             ' Written only when the count is above 100 and the date is not the sentinel. A
             ' target of 100 words or fewer is never saved.

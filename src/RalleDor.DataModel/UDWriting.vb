@@ -461,7 +461,7 @@ Public Class UDWriting
             Next
         End Sub
         Public Class clsWordCountHistoryItem
-            Public dtWhen As Date = "#2000-01-01 00:00:00#"
+            Public dtWhen As Date = DEFAULT_DATE
             Public iCount As Integer = 0
             Sub New(dWhen As Date, Count As Integer)
                 dtWhen = dWhen

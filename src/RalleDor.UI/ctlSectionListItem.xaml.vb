@@ -45,7 +45,7 @@ Partial Public Class ctlSectionListItem
         ' Format gives day, full month name and two-digit year.
         txtCreated.Text = "Created: " & m_objSection.dtCreated.ToString("dd-MMMM-yy")
 
-        If m_objSection.dtModified <> "#2000-01-01 00:00:00#" Then
+        If m_objSection.dtModified <> DEFAULT_DATE Then
             txtModified.Text = "Modified: " & m_objSection.dtModified.ToString("dd-MMMM-yy")
             ' txtModified starts collapsed in the XAML and is only shown here.
             SetVisibility(txtModified, True, False)

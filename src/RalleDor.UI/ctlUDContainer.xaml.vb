@@ -73,8 +73,8 @@ Public Class ctlUDContainer
 
         ' The style is Normal plus 1 when read-only and plus 2 when dimmed, so a read-only, dimmed
         ' item gets Normal+3. Callers pass -1 (VB True) or 0.
-        If bReadOnly <> 0 Then eStyle += 1
-        If bTranslucent = True Then eStyle += 2
+        If bReadOnly <> 0 Then eStyle += ctlListViewItem.eStyle.NoNameChange
+        If bTranslucent = True Then eStyle += ctlListViewItem.eStyle.Translucent
 
         I = New ctlListViewItem(objItem, eStyle, szNameOverride)
         ' ListItemItemSelected opens a thought's owner on its thought tab; the item must not also
@@ -210,7 +210,7 @@ Public Class ctlUDContainer
         ' history.
         m_objItem.bThoughtTabActive = tbMain.SelectedIndex = THOUGHTTAB
         If tbMain.SelectedIndex = 0 Then RaiseEvent AddToHistory(m_objItem)
-        If tbMain.SelectedIndex = 1 Then RaiseEvent AddToHistory(m_objItem.objThought)
+        If tbMain.SelectedIndex = THOUGHTTAB Then RaiseEvent AddToHistory(m_objItem.objThought)
 
         If tbMain.SelectedItem Is tabHelp Then
             ' Help is loaded once for the life of this control.

@@ -55,7 +55,7 @@ Partial Public Class ctlUDProductivity
 
         ' 1 Jan 2000 is the "not set" sentinel; the Clear button writes the same value, so both
         ' must change together.
-        If m_objItem.dtTarget <> CDate("#2000-01-01#") Then  ' 1st Jan 2000 is flagged as "not set"
+        If m_objItem.dtTarget <> CDate(DEFAULT_DATE) Then  ' 1st Jan 2000 is flagged as "not set"
             dtTarget.SelectedDate = m_objItem.dtTarget
             CalculateTarget()
             DrawGraph()
@@ -216,7 +216,7 @@ Partial Public Class ctlUDProductivity
     Private Sub tbClear_MouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles btClear.Click
 
         m_objItem.iTargetWordCount = 0
-        m_objItem.dtTarget = CDate("#2000-01-01#")
+        m_objItem.dtTarget = CDate(DEFAULT_DATE)
         txtTargetCount.Text = ""
         dtTarget.SelectedDate = Nothing
         DrawGraph()

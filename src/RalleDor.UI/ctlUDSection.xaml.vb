@@ -68,12 +68,12 @@ Public Class ctlUDSection
         If m_objItem Is Nothing Or e.Source IsNot tbMain Then Exit Sub
 
         ' Index 1 must stay the Thoughts tab, matching THOUGHTTAB and the tab order in the XAML.
-        m_objItem.bThoughtTabActive = tbMain.SelectedIndex = 1
+        m_objItem.bThoughtTabActive = tbMain.SelectedIndex = THOUGHTTAB
 
         If tbMain.SelectedIndex = 0 Then
             RaiseEvent AddToHistory(m_objItem)
         End If
-        If tbMain.SelectedIndex = 1 Then
+        If tbMain.SelectedIndex = THOUGHTTAB Then
             RaiseEvent AddToHistory(m_objItem.objThought)
         End If
 

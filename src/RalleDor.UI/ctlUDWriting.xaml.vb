@@ -190,7 +190,7 @@ Public Class ctlUDWriting
     End Sub
 
     Sub ShowThoughtTab()
-        Me.SetTabIndex(1)
+        Me.SetTabIndex(THOUGHTTAB)
     End Sub
 
     ''' <summary>
