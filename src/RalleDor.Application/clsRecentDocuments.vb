@@ -111,13 +111,13 @@ Public Class clsRecentDocuments
         Public Property ComponentString As String
             Get
                 ' Format is path, "¬|", LastModified, "¬|", then "1" if open or "0" if not.
-                Dim FullPath As String = FilePath & "¬|" & LastModified.ToString & "¬|"
+                Dim szComponents As String = FilePath & "¬|" & LastModified.ToString & "¬|"
 
-                If m_isOpen Then Return FullPath & "1" Else Return FullPath & "0"
+                If m_isOpen Then Return szComponents & "1" Else Return szComponents & "0"
             End Get
             Set(value As String)
-                Dim FCon() As String = Split(value, "¬|")
-                FilePath = FCon(0)
+                Dim aszComponents() As String = Split(value, "¬|")
+                FilePath = aszComponents(0)
 
                 ' InStrRev is 1-based and Substring 0-based, so this takes the text after the last
                 ' backslash. For "C:\docs\a.txt", InStrRev gives 8 and Substring(8) gives "a.txt".
@@ -125,11 +125,11 @@ Public Class clsRecentDocuments
                 FileName = FilePath.Substring(InStrRev(FilePath, "\"))
 
                 ' The implicit conversion to Date throws on text that is not a date.
-                If FCon.Count > 1 Then LastModified = FCon(1)
-                If FCon.Count > 2 Then
+                If aszComponents.Count > 1 Then LastModified = aszComponents(1)
+                If aszComponents.Count > 2 Then
                     ' A non-numeric flag throws here. Only a value above zero marks the entry
                     ' open; otherwise it starts closed.
-                    If CInt(FCon(2)) > 0 Then
+                    If CInt(aszComponents(2)) > 0 Then
                         isOpen = True
                     End If
                 End If

@@ -112,13 +112,13 @@ Module modCrash
 
             If IO.File.Exists(szCrashFile + ".bak") = False Then Return False
 
-            Dim szCrashedFileSize As Integer = 0
-            If IO.File.Exists(szCrashFile) Then szCrashedFileSize = GetFileSize(szCrashFile)
-            Dim szBackupFileSize As Integer = GetFileSize(szCrashFile + ".bak")
+            Dim iCrashedFileSize As Integer = 0
+            If IO.File.Exists(szCrashFile) Then iCrashedFileSize = GetFileSize(szCrashFile)
+            Dim iBackupFileSize As Integer = GetFileSize(szCrashFile + ".bak")
             ' Size decides which copy is newer, and the backup must be strictly larger. A missing
             ' document counts as 0 bytes, so any non-empty backup wins. Equal sizes keep the
             ' document as it is.
-            If szBackupFileSize <= szCrashedFileSize Then Return False
+            If iBackupFileSize <= iCrashedFileSize Then Return False
 
             Dim objLoader As New UDContainer
             objLoader.FilePath = szCrashFile + ".bak"

@@ -171,10 +171,10 @@ Public Class clsWordDictionary
                     id = id + 1
                     objWordLookup.id = id
 
-                    Dim br As String = sReader.ReadLine()
+                    Dim szLine As String = sReader.ReadLine()
                     ' Each line is word|offset~offset|id~id, and the third field is optional. A
                     ' line without "|" throws, which ends the load.
-                    Dim objWordSplits() As String = Split(br, "|")
+                    Dim objWordSplits() As String = Split(szLine, "|")
                     Dim objMeanings() As String
                     Dim objSimilars() As String
                     Dim szMeaning As String
@@ -379,10 +379,10 @@ Public Class clsWordDictionary
 
         'get each of the fields
         Dim objBinRdr As New IO.BinaryReader(m_fsMeaningFile)
-        Dim lFilePosition As Integer
+        Dim iItem As Integer
         'file offsets of similar records
         Dim lSimilarCount As Integer = objBinRdr.ReadInt32()
-        For lFilePosition = 0 To lSimilarCount - 1
+        For iItem = 0 To lSimilarCount - 1
             objMeaning.objFPSimilarRecords.Add(objBinRdr.ReadInt64())
         Next
         'type
@@ -393,7 +393,7 @@ Public Class clsWordDictionary
         objMeaning.szMeanings = objBinRdr.ReadString()
         'word index
         Dim lIndexCount As Integer = objBinRdr.ReadInt32()
-        For lFilePosition = 0 To lIndexCount - 1
+        For iItem = 0 To lIndexCount - 1
             objMeaning.objLookupIndices.Add(objBinRdr.ReadInt64())
         Next
 

@@ -57,11 +57,11 @@ Public Class clsPersonalDictionary
         ' The file is rebuilt from the remaining list rather than edited in place.
         System.IO.File.Delete(m_txtDictionaryName)
         System.IO.File.Create(m_txtDictionaryName).Close()
-        Dim letters(m_objWordList.Count) As String
+        Dim aszWords(m_objWordList.Count) As String
         For i As Integer = 0 To m_objWordList.Count - 1
-            letters(i) = m_objWordList.Item(i)
+            aszWords(i) = m_objWordList.Item(i)
         Next
-        System.IO.File.WriteAllLines(m_txtDictionaryName, letters)
+        System.IO.File.WriteAllLines(m_txtDictionaryName, aszWords)
     End Sub
 
     Public Sub Purge()

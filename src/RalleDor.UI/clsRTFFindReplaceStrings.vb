@@ -45,10 +45,10 @@ Public Class clsRTFFindReplaceStrings
             Dim objFD As New FlowDocument
             ' ASCII encoding turns any non-ASCII character in szRTF into a '?' byte before
             ' loading.
-            Dim szEncoder As New ASCIIEncoding
+            Dim objEncoder As New ASCIIEncoding
             Dim msTemp As MemoryStream
 
-            msTemp = New MemoryStream(szEncoder.GetBytes(szRTF))
+            msTemp = New MemoryStream(objEncoder.GetBytes(szRTF))
             If msTemp Is Nothing Then Return szRTF
             Dim objTR As New TextRange(objFD.ContentStart, objFD.ContentEnd)
             objTR.Load(msTemp, DataFormats.Rtf)

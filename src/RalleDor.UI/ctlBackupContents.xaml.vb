@@ -29,12 +29,12 @@ Public Class ctlBackupContents
 
     Public Event BackupRestored(ByVal objUDC As UDContainer)
     Private Sub RestoreBackup(ByVal szTimestamp As String)
-        Dim bResponse As MsgBoxResult
-        bResponse = modMain.ProductMessageBox("You are about to restore the backup from " & szTimestamp & "." & vbNewLine & _
+        Dim eResponse As MsgBoxResult
+        eResponse = modMain.ProductMessageBox("You are about to restore the backup from " & szTimestamp & "." & vbNewLine & _
                                       "This will not overwrite anything you already have open and will create it as a new entry in your Explorer." & vbNewLine & vbNewLine & _
                                       "Are you sure?", MsgBoxStyle.YesNoCancel, "RalleDor")
         ' No and Cancel both abort.
-        If bResponse <> MsgBoxResult.Yes Then Exit Sub
+        If eResponse <> MsgBoxResult.Yes Then Exit Sub
         Dim objMs As IO.MemoryStream
         objMs = modZip.ZipExtractDocumentFromBackup(m_szFilePath, szTimestamp)
         If Not objMs Is Nothing Then
@@ -54,10 +54,10 @@ Public Class ctlBackupContents
     End Sub
 
     Private Sub DeleteBackup(ByVal szTimestamp As String)
-        Dim bResponse As MsgBoxResult
-        bResponse = modMain.ProductMessageBox("You are about to permanently delete the backup from " & szTimestamp & "." & vbNewLine & vbNewLine & _
+        Dim eResponse As MsgBoxResult
+        eResponse = modMain.ProductMessageBox("You are about to permanently delete the backup from " & szTimestamp & "." & vbNewLine & vbNewLine & _
                                       "Are you sure?", MsgBoxStyle.YesNoCancel, "RalleDor")
-        If bResponse <> MsgBoxResult.Yes Then Exit Sub
+        If eResponse <> MsgBoxResult.Yes Then Exit Sub
         If modZip.ZipDeleteDocumentFromBackup(m_szFilePath, szTimestamp) Then
             ' Rebuilt from the archive so the list shows what is stored after the delete.
             UpdateList()

@@ -211,7 +211,7 @@ Partial Public Class ctlNotedRichTextBox
         Dim szFound As String
         Dim iFindIndex As Integer
         Dim ctrTPNext As TextPointer
-        Dim iTR As TextRange
+        Dim objReplaceTR As TextRange
         Dim eCompare As StringComparison
         Dim iTotalCount As Integer = 0
         '-----
@@ -229,8 +229,8 @@ Partial Public Class ctlNotedRichTextBox
                     iFindIndex = szFound.LastIndexOf(szFind, eCompare)
                     Do While iFindIndex >= 0
                         ctrTPNext = ctrP.GetPositionAtOffset(iFindIndex)
-                        iTR = New TextRange(ctrTPNext, ctrTPNext.GetPositionAtOffset(szFind.Length))
-                        ReplaceTextRangeText(iTR, szReplace, bMatchCase)
+                        objReplaceTR = New TextRange(ctrTPNext, ctrTPNext.GetPositionAtOffset(szFind.Length))
+                        ReplaceTextRangeText(objReplaceTR, szReplace, bMatchCase)
                         iTotalCount += 1
                         If iFindIndex > 0 Then
                             ' Searching back from iFindIndex - 1 means the next match must end
