@@ -4,8 +4,7 @@ Public Class clsSerialise
             Dim ms As New System.IO.MemoryStream()
             Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
             bf.Serialize(ms, obj)
-            Dim byS() As Byte = ms.ToArray()
-            Return byS
+            Return ms.ToArray()
         Catch ex As Exception
             Return Nothing
         End Try
@@ -14,14 +13,13 @@ Public Class clsSerialise
         Try
             Dim ms1 As New System.IO.MemoryStream(byteData)
             Dim bf1 As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-            Dim obj1 As Object = bf1.Deserialize(ms1)
-            Return obj1
+            Return bf1.Deserialize(ms1)
         Catch ex As Exception
             Return Nothing
         End Try
     End Function
     Public Function ObjectCopy(ByVal objSource As Object) As Object
         Dim byData As Byte() = SerialiseObject(objSource)
-        Return DeserialiseObject((byData))
+        Return DeserialiseObject(byData)
     End Function
 End Class

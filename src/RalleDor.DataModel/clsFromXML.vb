@@ -179,8 +179,7 @@ Module modToXML
     ''' </summary>
     Public ReadOnly Property XMLIdGenerator() As Integer
         Get
-            Dim iKey As Integer = m_iObjectCounter
-            m_iObjectCounter = iKey + 1
+            m_iObjectCounter += 1
             Return m_iObjectCounter
         End Get
     End Property

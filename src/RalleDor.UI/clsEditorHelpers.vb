@@ -99,17 +99,14 @@ Friend Class clsEditorHelpers
     End Function
     Friend Shared Function GetInlineUIContainerFromPosition(position As TextPointer) As InlineUIContainer
 
-        Dim inline As InlineUIContainer = GetAncestorInline(position, GetType(InlineUIContainer))
-        Return inline
+        Return GetAncestorInline(position, GetType(InlineUIContainer))
 
     End Function
 
     Friend Shared Function GetBlockUIContainerFromPosition(position As TextPointer) As System.Windows.Documents.BlockUIContainer
         ' Only a direct parent counts, so a position nested deeper inside the container gives
         ' Nothing.
-        Dim b As BlockUIContainer = TryCast(position.Parent, BlockUIContainer)
-
-        Return b
+        Return TryCast(position.Parent, BlockUIContainer)
     End Function
 
     Friend Shared Function GetImageAncestor(position As TextPointer) As Controls.Image

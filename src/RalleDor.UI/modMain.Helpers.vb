@@ -32,11 +32,8 @@ Partial Module modMain
         Dim szAssemblyName As String = Assembly.GetExecutingAssembly().GetName().Name
         Dim szFullRelativePath As String = String.Format("pack://application:,,,/{0};component{1}", szAssemblyName, szAbsImagePath)
         Dim isc As New ImageSourceConverter
-        Dim bi As ImageSource = Nothing
 
-        bi = isc.ConvertFromString(szFullRelativePath)
-
-        Return bi
+        Return isc.ConvertFromString(szFullRelativePath)
     End Function
 
     ''' <summary>
@@ -44,8 +41,6 @@ Partial Module modMain
     ''' decides the result; anything else, Nothing included, gives "[Unknown]".
     ''' </summary>
     Public Function GetUDObjectType(ByVal obj As Object) As String
-        Dim str As String = "[Unknown]"
-
         'generic functions
         If TypeOf obj Is UDContainer Then Return "Document"
         If TypeOf obj Is UDFolder Then Return "Folder"
@@ -57,7 +52,7 @@ Partial Module modMain
         If TypeOf obj Is UDTwist Then Return "Twist"
         If TypeOf obj Is UDMilepost Then Return "Milepost"
 
-        Return str
+        Return "[Unknown]"
     End Function
 
     ''' <summary>
