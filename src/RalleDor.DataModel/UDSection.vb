@@ -699,10 +699,7 @@ Public Class UDSection
         If Not m_objSections.Contains(objBefore) Then Return False
 
         If m_objSections.Contains(objSelected) Then
-            Dim iFrom As Integer = m_objSections.IndexOf(objSelected)
-            Dim iTo As Integer = m_objSections.IndexOf(objBefore)
-            If iFrom < iTo Then iTo = iTo - 1
-            m_objSections.Move(iFrom, iTo)
+            MoveBefore(m_objSections, objSelected, objBefore)
         Else
             ' First, we remove it from its current parent. May need to make a backup first?
             Dim objOldParent As UDSection = TryCast(objSelected.objParent, UDSection)

@@ -287,10 +287,7 @@ Public Class UDWriting
 
         If m_objSections.Contains(objSelected) Then
             'Move its childs position in the parents collection
-            Dim iFrom As Integer = m_objSections.IndexOf(objSelected)
-            Dim iTo As Integer = m_objSections.IndexOf(objBefore)
-            If iFrom < iTo Then iTo = iTo - 1
-            m_objSections.Move(iFrom, iTo)
+            MoveBefore(m_objSections, objSelected, objBefore)
         Else
             'Remove from other parent, with its word-count hookup
             Dim objOldParent As UDSection = TryCast(objSelected.objParent, UDSection)

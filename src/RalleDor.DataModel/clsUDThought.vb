@@ -293,10 +293,7 @@ Public Class UDThoughts : Inherits UDObjectCollection
 
         End If
 
-        Dim iFrom As Integer = Me.objChildren.IndexOf(objSelected)
-        Dim iTo As Integer = Me.objChildren.IndexOf(objBefore)
-        If iFrom < iTo Then iTo -= 1
-        Me.objChildren.Move(iFrom, iTo)
+        MoveBefore(Me.objChildren, objSelected, objBefore)
 
         NotifyPropertyChanged("objChildren")
         objSelected.NotifyPropertyChanged("IsSelected")

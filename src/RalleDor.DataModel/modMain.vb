@@ -356,4 +356,15 @@ Module modMain
     Public m_objCopyPasteObject As UDObject = Nothing
 #End Region
 
+    ''' <summary>
+    ''' Moves objItem to stand just before objBefore. Move takes the index after the removal, so a
+    ''' later target is one lower: in [A,B,C], A before C gives [B,A,C].
+    ''' </summary>
+    Friend Sub MoveBefore(Of T)(ByVal objList As ObjectModel.ObservableCollection(Of T), ByVal objItem As T, ByVal objBefore As T)
+        Dim iFrom As Integer = objList.IndexOf(objItem)
+        Dim iTo As Integer = objList.IndexOf(objBefore)
+        If iFrom < iTo Then iTo -= 1
+        objList.Move(iFrom, iTo)
+    End Sub
+
 End Module
