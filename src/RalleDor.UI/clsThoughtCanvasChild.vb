@@ -96,10 +96,8 @@ Public Class clsThoughtCanvasChild
         ' GetWindow returns Nothing while the control is outside a window, and the exception is
         ' swallowed; such a child never gets the Delete key.
         Try
-            If m_objKeyWindow IsNot Nothing Then
-                RemoveHandler m_objKeyWindow.KeyDown, AddressOf TestKey
-                m_objKeyWindow = Nothing
-            End If
+            ' A child loaded again (re-parented or docked) first drops its old window's handler.
+            clsThoughtCanvasChild_Unloaded(sender, e)
             m_objKeyWindow = Window.GetWindow(Me)
             AddHandler m_objKeyWindow.KeyDown, New System.Windows.Input.KeyEventHandler(AddressOf TestKey)
         Catch ex As Exception
