@@ -58,11 +58,10 @@ Partial Public Class ctlUDProductivity
         If m_objItem.dtTarget <> CDate(DEFAULT_DATE) Then  ' 1st Jan 2000 is flagged as "not set"
             dtTarget.SelectedDate = m_objItem.dtTarget
             CalculateTarget()
-            DrawGraph()
         Else
             dtTarget.SelectedDate = Nothing
-            DrawGraph()
         End If
+        DrawGraph()
 
         SetupForBackupFile()
 
