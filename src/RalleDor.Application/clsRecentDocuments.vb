@@ -21,12 +21,9 @@ Public Class clsRecentDocuments
     Public Sub Initialize()
         Call BusyIndicator.ShowBusyIndicator(True, "Opening Documents", Nothing)
         Dim bOpened As Boolean
-        ' The For bound is fixed on entry, but RemoveFromList can shrink the list during the loop.
-        For r = 0 To m_objRecentDocuments.Count - 1
-            ' Stops Item(r) from reading past the end once entries have been removed.
-            If r >= m_objRecentDocuments.Count Then Exit For
-
-            Dim objRD As clsRecentDocument = m_objRecentDocuments.Item(r)
+        ' ToArray takes a snapshot, so an entry that fails to open can be removed from the list
+        ' without the next one being skipped.
+        For Each objRD As clsRecentDocument In m_objRecentDocuments.ToArray
             bOpened = False
             If objRD.isOpen Then
                 ' The handler reports success through the ByRef flag. An entry that no handler
