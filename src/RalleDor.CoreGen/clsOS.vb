@@ -14,7 +14,7 @@ Public Class clsOS
     End Property
     Public ReadOnly Property IsVistaGroup() As Boolean
         Get
-            If m_Type = eType.Win7 Or m_Type = eType.Vista Or m_Type = eType.Win2008 Then
+            If m_Type = eType.Win8 Or m_Type = eType.Win7 Or m_Type = eType.Vista Or m_Type = eType.Win2008 Then
                 Return True
             Else
                 Return False
@@ -24,7 +24,10 @@ Public Class clsOS
     Public ReadOnly Property PlatformPrecision() As Integer
         Get
             Try
-                Dim prec As String = Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
+                ' A 32-bit process on a 64-bit system sees x86 here, and the system's own architecture
+                ' in PROCESSOR_ARCHITEW6432.
+                Dim prec As String = Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432")
+                If String.IsNullOrEmpty(prec) Then prec = Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
                 Return IIf(String.IsNullOrEmpty(prec) Or String.Compare(prec, 0, "x86", 0, 3, True) = 0, 32, 64)
             Catch ex As Exception
                 Return 0
@@ -86,9 +89,9 @@ Public Class clsOS
                                 Case 0
                                     m_Type = eType.Vista
                                 Case 1
-                                    m_Type = eType.Win2008
-                                Case 2
                                     m_Type = eType.Win7
+                                Case 2
+                                    m_Type = eType.Win8
                             End Select
                     End Select
                 Case PlatformID.WinCE
@@ -114,6 +117,7 @@ Public Class clsOS
         Vista
         Win2008
         Win7
+        Win8
         Unix
         MAC
         WinCE

@@ -68,4 +68,19 @@ Public Class CoreGenTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PlatformPrecisionOfA32BitProcessOnA64BitSystemIs64()
+        Dim aszNames As String() = {"PROCESSOR_ARCHITECTURE", "PROCESSOR_ARCHITEW6432"}
+        Dim aszSaved As String() = aszNames.Select(Function(sz) Environment.GetEnvironmentVariable(sz)).ToArray
+        Try
+            Environment.SetEnvironmentVariable("PROCESSOR_ARCHITECTURE", "x86")
+            Environment.SetEnvironmentVariable("PROCESSOR_ARCHITEW6432", "AMD64")
+            Assert.Equal(64, New clsOS().PlatformPrecision)
+        Finally
+            For i As Integer = 0 To aszNames.Length - 1
+                Environment.SetEnvironmentVariable(aszNames(i), aszSaved(i))
+            Next
+        End Try
+    End Sub
+
 End Class
