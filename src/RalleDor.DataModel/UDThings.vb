@@ -9,7 +9,7 @@ Public Class UDThings
     Public Sub New()
         Me.txtTreeIcon = "/Classes/UDElements/UDThings/things48.png"
         Me.txtTreeIconSelected = "/Classes/UDElements/UDThings/things48.png"
-        Me.ChildType = eChildType.Thought
+        Me.ChildType = eChildType.Thing
     End Sub
 
     Public Sub New(ByVal objParent As UDElements)
@@ -17,7 +17,7 @@ Public Class UDThings
         Me.txtName = "Things"
         Me.txtTreeIcon = "/Classes/UDElements/UDThings/things48.png"
         Me.txtTreeIconSelected = "/Classes/UDElements/UDThings/things48.png"
-        Me.ChildType = eChildType.Thought
+        Me.ChildType = eChildType.Thing
     End Sub
 
     Public Overrides Function GetContextMenu() As System.Windows.Controls.ContextMenu
