@@ -261,10 +261,10 @@ Public Class UDObject
         If txtName <> "" Then objTX.WriteAttributeString("Name", txtName)
         ' Status is written as the enum's integer and read back with CInt.
         objTX.WriteAttributeString("Status", Status)
-        If dtCreated <> #1/1/2000# Then objTX.WriteAttributeString("Created", dtCreated.ToString)
-        If dtModified <> #1/1/2000# Then objTX.WriteAttributeString("Modified", dtModified.ToString)
-        If dtDraft <> #1/1/2000# Then objTX.WriteAttributeString("Draft", dtDraft.ToString)
-        If dtCompleted <> #1/1/2000# Then objTX.WriteAttributeString("Completed", dtCompleted.ToString)
+        If dtCreated <> #1/1/2000# Then objTX.WriteAttributeString("Created", dtCreated.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
+        If dtModified <> #1/1/2000# Then objTX.WriteAttributeString("Modified", dtModified.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
+        If dtDraft <> #1/1/2000# Then objTX.WriteAttributeString("Draft", dtDraft.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
+        If dtCompleted <> #1/1/2000# Then objTX.WriteAttributeString("Completed", dtCompleted.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
     End Sub
 
     Friend Overridable Function ReadFromXML(ByRef objNode As System.Xml.XmlNode) As Boolean
@@ -277,10 +277,10 @@ Public Class UDObject
             End If
             If Not objNode.Attributes.GetNamedItem("Name") Is Nothing Then txtName = objNode.Attributes.GetNamedItem("Name").Value
             If Not objNode.Attributes.GetNamedItem("Status") Is Nothing Then Status = CInt(objNode.Attributes.GetNamedItem("Status").Value)
-            If Not objNode.Attributes.GetNamedItem("Created") Is Nothing Then dtCreated = CDate(objNode.Attributes.GetNamedItem("Created").Value)
-            If Not objNode.Attributes.GetNamedItem("Modified") Is Nothing Then dtModified = CDate(objNode.Attributes.GetNamedItem("Modified").Value)
-            If Not objNode.Attributes.GetNamedItem("Draft") Is Nothing Then dtDraft = CDate(objNode.Attributes.GetNamedItem("Draft").Value)
-            If Not objNode.Attributes.GetNamedItem("Completed") Is Nothing Then dtCompleted = CDate(objNode.Attributes.GetNamedItem("Completed").Value)
+            If Not objNode.Attributes.GetNamedItem("Created") Is Nothing Then dtCreated = DateFromXML(objNode.Attributes.GetNamedItem("Created").Value)
+            If Not objNode.Attributes.GetNamedItem("Modified") Is Nothing Then dtModified = DateFromXML(objNode.Attributes.GetNamedItem("Modified").Value)
+            If Not objNode.Attributes.GetNamedItem("Draft") Is Nothing Then dtDraft = DateFromXML(objNode.Attributes.GetNamedItem("Draft").Value)
+            If Not objNode.Attributes.GetNamedItem("Completed") Is Nothing Then dtCompleted = DateFromXML(objNode.Attributes.GetNamedItem("Completed").Value)
             Return True
         Catch ex As Exception
             Return False

@@ -94,9 +94,7 @@ Public Class UDProductivity : Inherits UDObjectCollection
             ' target of 100 words or fewer is never saved.
             objTX.WriteStartElement("Target")
             objTX.WriteAttributeString("WordCount", iTargetWordCount)
-            ' Saved as the plain ToString of the date. The read side wraps this text in '#'
-            ' before converting it back.
-            objTX.WriteAttributeString("Date", dtTarget.ToString)
+            objTX.WriteAttributeString("Date", dtTarget.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
             objTX.WriteEndElement()
         End If
         If txtBackupFile <> "" Then
@@ -129,7 +127,7 @@ Public Class UDProductivity : Inherits UDObjectCollection
             Dim objNodeGoals As XmlNode = objNodeProductivity.SelectSingleNode("Target")
             If objNodeGoals IsNot Nothing Then
                 iTargetWordCount = CInt(objNodeGoals.Attributes("WordCount").Value)
-                dtTarget = CDate("#" & objNodeGoals.Attributes("Date").Value & "#")
+                dtTarget = DateFromXML(objNodeGoals.Attributes("Date").Value)
             End If
 
             '// Backup file

@@ -348,6 +348,22 @@ Module modMain
 
 #Region " M E M O R Y   S T R E A M S "
     Public Const DEFAULT_DATE As String = "#2000-01-01 00:00:00#"
+
+    ''' <summary>
+    ''' Dates are written into a document in this invariant form, so the file reads back the same
+    ''' under any regional format.
+    ''' </summary>
+    Public Const XML_DATE_FORMAT As String = "yyyy-MM-dd HH:mm:ss"
+
+    ''' <summary>
+    ''' Reads a date written in XML_DATE_FORMAT. A file saved before that form holds the saving
+    ''' machine's own format, which is read as before.
+    ''' </summary>
+    Public Function DateFromXML(ByVal szDate As String) As Date
+        Dim dtDate As Date
+        If Date.TryParseExact(szDate, XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dtDate) Then Return dtDate
+        Return CDate(szDate)
+    End Function
 #End Region
 #Region " D O C U M E N T   F R A G M E N T   C O P Y / P A S T E "
     ''' <summary>
