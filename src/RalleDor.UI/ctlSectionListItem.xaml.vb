@@ -96,24 +96,24 @@ Partial Public Class ctlSectionListItem
         txtCompleted.Text = "Completed: " & m_objSection.dtCompleted.ToString("dd-MMMM-yy")
 
         Select Case m_objSection.Status
-            Case UDObject.eStatus.Draft
+            Case UDObject.eStatus.Completed
                 txtDraft.Text = "Draft: " & m_objSection.dtDraft.ToString("dd-MMMM-yy")
                 If Not m_bLoading Then m_objSection.dtCompleted = Now
                 txtCompleted.Text = "Completed: " & m_objSection.dtCompleted.ToString("dd-MMMM-yy")
-                SetStatusAppearance(Colors.GreenYellow, 1.0, 5, 10, 1.0)
+                SetStatusAppearance(Colors.Red, 1.0, 5, 10, 1.0)
 
-            Case UDObject.eStatus.InProgess
+            Case UDObject.eStatus.Draft
                 'clear completed date
                 If Not m_bLoading Then m_objSection.dtDraft = Now
                 txtDraft.Text = "Draft: " & m_objSection.dtDraft.ToString("dd-MMMM-yy")
                 txtCompleted.Text = ""
-                SetStatusAppearance(Colors.Yellow, 1.0, 5, 10, 1.0)
+                SetStatusAppearance(Colors.GreenYellow, 1.0, 5, 10, 1.0)
 
-            Case UDObject.eStatus.Completed
-                'clear draft date.
+            Case UDObject.eStatus.InProgess
+                'clear draft and completed dates.
                 txtDraft.Text = ""
                 txtCompleted.Text = ""
-                SetStatusAppearance(Colors.Red, 1.0, 5, 10, 1.0)
+                SetStatusAppearance(Colors.Yellow, 1.0, 5, 10, 1.0)
 
         End Select
 
