@@ -62,8 +62,9 @@ Public Class clsThoughtsEditor
         Return CM
     End Function
     ''' <summary>
-    ''' The canvas content is copied into a new Free Thought and replaced by one link to it. Any
-    ''' exception ends the hive silently at whatever step it had reached.
+    ''' The canvas content is copied into a new Free Thought and replaced by one link to it. An
+    ''' exception before the canvas is emptied puts the canvas back as it was, and either way the
+    ''' failure is shown.
     ''' </summary>
     Private Sub HiveToFreeThought()
         Dim msg As String = "You about to hive the contents of this thoughts canvas to a new Free Thought." & vbCrLf & vbCrLf
@@ -76,6 +77,8 @@ Public Class clsThoughtsEditor
         ' No, Cancel or closing the box all abort. Only Yes proceeds.
         If ProductMessageBox(msg, MsgBoxStyle.YesNoCancel, "RalleDor") <> MsgBoxResult.Yes Then Exit Sub
 
+        Dim iChildren As Integer = objCanvasChildren.Count
+        Dim bCleared As Boolean = False
         Try
             ' Every child moves 80 right and 80 down, clearing the top-left corner for the link
             ' added at (1,1).
@@ -102,11 +105,18 @@ Public Class clsThoughtsEditor
             ' The canvas is emptied, and the second collect saves it holding only the link to the
             ' new thought.
             objCanvasChildren.Clear()
+            bCleared = True
             AddNewThoughtLink(objNewThought, New Point(5, 5))
             objThought.objParent.CollectAllData()
             objThought.CollectAllData()
         Catch ex As Exception
-
+            If Not bCleared Then
+                If objCanvasChildren.Count > iChildren Then DeleteChild(objCanvasChildren(iChildren))
+                For Each objChild As clsThoughtCanvasChild In objCanvasChildren
+                    objChild.Position = New Point(objChild.Position.X - 80, objChild.Position.Y - 80)
+                Next
+            End If
+            ProductMessageBox("The thoughts canvas could not be hived. " & ex.Message, MsgBoxStyle.OkOnly, "RalleDor")
         End Try
     End Sub
     Public Overrides Sub PasteThoughtControl()
