@@ -261,10 +261,10 @@ Public Class UDObject
         If txtName <> "" Then objTX.WriteAttributeString("Name", txtName)
         ' Status is written as the enum's integer and read back with CInt.
         objTX.WriteAttributeString("Status", Status)
-        If dtCreated <> #1/1/2000# Then objTX.WriteAttributeString("Created", dtCreated.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
-        If dtModified <> #1/1/2000# Then objTX.WriteAttributeString("Modified", dtModified.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
-        If dtDraft <> #1/1/2000# Then objTX.WriteAttributeString("Draft", dtDraft.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
-        If dtCompleted <> #1/1/2000# Then objTX.WriteAttributeString("Completed", dtCompleted.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
+        If dtCreated <> #1/1/2000# Then objTX.WriteAttributeString("Created", DateToXML(dtCreated))
+        If dtModified <> #1/1/2000# Then objTX.WriteAttributeString("Modified", DateToXML(dtModified))
+        If dtDraft <> #1/1/2000# Then objTX.WriteAttributeString("Draft", DateToXML(dtDraft))
+        If dtCompleted <> #1/1/2000# Then objTX.WriteAttributeString("Completed", DateToXML(dtCompleted))
     End Sub
 
     Friend Overridable Function ReadFromXML(ByRef objNode As System.Xml.XmlNode) As Boolean

@@ -94,7 +94,7 @@ Public Class UDProductivity : Inherits UDObjectCollection
             ' target of 100 words or fewer is never saved.
             objTX.WriteStartElement("Target")
             objTX.WriteAttributeString("WordCount", iTargetWordCount)
-            objTX.WriteAttributeString("Date", dtTarget.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture))
+            objTX.WriteAttributeString("Date", DateToXML(dtTarget))
             objTX.WriteEndElement()
         End If
         If txtBackupFile <> "" Then

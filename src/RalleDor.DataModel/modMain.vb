@@ -355,6 +355,10 @@ Module modMain
     ''' </summary>
     Public Const XML_DATE_FORMAT As String = "yyyy-MM-dd HH:mm:ss"
 
+    Public Function DateToXML(ByVal dtDate As Date) As String
+        Return dtDate.ToString(XML_DATE_FORMAT, Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     ''' <summary>
     ''' Reads a date written in XML_DATE_FORMAT. A file saved before that form holds the saving
     ''' machine's own format, which is read as before.
